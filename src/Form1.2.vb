@@ -225,9 +225,10 @@ Partial Public Class Form1
                             t0_ISO = If(r(__Nip_ISO), "").ToString
                         End If
                         ' The lookup key is the ISO prefix followed by the NIP, for example "PL"
-                        ' and "1234567890" give "PL1234567890". The checkboxes decide whether to
-                        ' search by NIP only and whether a missing counterparty is created.
-                        Kontrahent1 = JK_OPT_Odszukaj_Kontrahenta(JK_OPT_Login, JK_OPT_Sesja, t0_ISO & IIf(Not __Nip.Trim.ToUpper = "BRAK", If(r(__Nip), "").ToString, ""), IIf(CheckBox_Tylko_Po_Nipie.Checked, JK_OPT_Oddaj_Kontrahenta_Szukaj_po_Enum.Szukaj_po_Nip, JK_OPT_Oddaj_Kontrahenta_Szukaj_po_Enum.Szukaj_po_Nazwie_866), IIf(CheckBox_Zakladac_KNT.Checked, JK_OPT_Oddaj_Kontrahenta_akcja_jak_nie_ma_Enum.Zakladac_kontrahenta_jak_nie_znajdzie, JK_OPT_Oddaj_Kontrahenta_akcja_jak_nie_ma_Enum.Nie_zakladac_kontrahenta_jak_nie_znajdzie), Dane_Podmiotu, False)
+                        ' and "1234567890" give "PL1234567890". The checkboxes and the radio buttons
+                        ' decide the search order (NIP only, NIP first or acronym first) and whether a
+                        ' missing counterparty is created.
+                        Kontrahent1 = JK_OPT_Odszukaj_Kontrahenta(JK_OPT_Login, JK_OPT_Sesja, t0_ISO & IIf(Not __Nip.Trim.ToUpper = "BRAK", If(r(__Nip), "").ToString, ""), IIf(CheckBox_Tylko_Po_Nipie.Checked, JK_OPT_Oddaj_Kontrahenta_Szukaj_po_Enum.Szukaj_po_Nip, IIf(RadioButton_Po_Akronimie.Checked, JK_OPT_Oddaj_Kontrahenta_Szukaj_po_Enum.Szukaj_po_Akronimie, JK_OPT_Oddaj_Kontrahenta_Szukaj_po_Enum.Szukaj_po_Nazwie_866)), IIf(CheckBox_Zakladac_KNT.Checked, JK_OPT_Oddaj_Kontrahenta_akcja_jak_nie_ma_Enum.Zakladac_kontrahenta_jak_nie_znajdzie, JK_OPT_Oddaj_Kontrahenta_akcja_jak_nie_ma_Enum.Nie_zakladac_kontrahenta_jak_nie_znajdzie), Dane_Podmiotu, False)
                         ' When the returned counterparty has ID 1, the row's counterparty data are
                         ' also copied onto the record by the helper. Any other counterparty is
                         ' only assigned.

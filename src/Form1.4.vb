@@ -150,6 +150,63 @@ Partial Public Class Form1
 
     End Sub
 
+    Private Sub Button_Wczytaj_Click(sender As Object, e As EventArgs) Handles Button_Wczytaj.Click
+
+        If OpenFileDialog1.ShowDialog(Me) <> DialogResult.OK Then Exit Sub
+
+        Try
+            ' Pierwszy wiersz arkusza zawiera nazwy kolumn (HDR=YES).
+            connectionString = "Provider=Microsoft.ACE.OLEDB.12.0;Data Source=" & OpenFileDialog1.FileName & ";Extended Properties=""Excel 12.0;HDR=YES;IMEX=1"""
+            excelConnection = New OleDb.OleDbConnection(connectionString)
+            excelConnection.Open()
+
+            ' Arkusze pliku, nazwane jak przez sterownik Excela (np. "Arkusz1$").
+            ComboBox_Arkusz.Items.Clear()
+            For Each _row As DataRow In excelConnection.GetSchema("Tables").Rows
+                ComboBox_Arkusz.Items.Add(_row("TABLE_NAME").ToString)
+            Next
+            If ComboBox_Arkusz.Items.Count > 0 Then ComboBox_Arkusz.SelectedIndex = 0
+
+            ' Nowy plik - dane poprzedniego nie są dopisywane.
+            _DataTable = New DataTable
+
+            CheckBox_Excel.Enabled = True
+            Button_WczytajArkusz.Enabled = True
+            Button_Zapisz.Enabled = False
+        Catch ex As Exception
+            Call JK_Komunikat(1, 20, "Błąd", "Nie można otworzyć pliku:|" & OpenFileDialog1.FileName & "||" & ex.Message, "", 1, "", 0, True, -1, DialogResult.OK, -1, "", 0, Nothing)
+        End Try
+
+    End Sub
+
+    Private Sub CheckBox_Excel_CheckedChanged(sender As Object, e As EventArgs) Handles CheckBox_Excel.CheckedChanged
+        ComboBox_Arkusz.Enabled = CheckBox_Excel.Checked
+    End Sub
+
+    Private Sub CheckBox2_CheckedChanged(sender As Object, e As EventArgs) Handles CheckBox2.CheckedChanged
+        DateTimePicker1.Enabled = CheckBox2.Checked
+    End Sub
+
+    Private Sub CheckBox_Kurs_Reczny_CheckedChanged(sender As Object, e As EventArgs) Handles CheckBox_Kurs_Reczny.CheckedChanged
+        ' Kurs ręczny: typ kursu "<-->" i kurs z arkusza, więc wybór typu kursu jest zbędny.
+        ComboBox_Waluta.Enabled = Not CheckBox_Kurs_Reczny.Checked
+    End Sub
+
+    Private Sub ComboBox1_SelectedIndexChanged(sender As Object, e As EventArgs) Handles ComboBox1.SelectedIndexChanged
+        ' Stała data wpływu dotyczy tylko zakupu.
+        CheckBox2.Enabled = (ComboBox1.Text = "Zakup")
+        If Not CheckBox2.Enabled Then CheckBox2.Checked = False
+
+        ' Wiersze wczytane dla innego rodzaju mają jego kolumny - import dopiero po ponownym wczytaniu.
+        Button_Zapisz.Enabled = False
+    End Sub
+
+    Private Sub Button_Zapisz_Click(sender As Object, e As EventArgs) Handles Button_Zapisz.Click
+        If JK_CDN_LogowanieAutomatyczne("KH", ComboBox_Bazy_Wielofirmowosc) Then
+            Dodaj_Vat()
+        End If
+    End Sub
+
     Private Sub ComboBox_Bazy_Wielofirmowosc_SelectedIndexChanged(sender As Object, e As EventArgs) Handles ComboBox_Bazy_Wielofirmowosc.SelectedIndexChanged
 
     End Sub

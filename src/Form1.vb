@@ -14,7 +14,7 @@ Partial Public Class Form1
 
     Private components As System.ComponentModel.IContainer
 
-    Private Sub Form1_Load(sender As Object, e As EventArgs)
+    Private Sub Form1_Load(sender As Object, e As EventArgs) Handles MyBase.Load
 
         If My.Computer.Name.ToUpper = "DEVPC01".ToUpper Then
             Dim s As String = ""
@@ -86,6 +86,8 @@ Partial Public Class Form1
         f.ShowDialog(Me)
 
         f.SS_Dolny.Visible = False
+
+        JK_OPT_Wielofirmowosc(Me, False)
 
         ' Setting SelectedIndex to 0 on an empty list would throw, hence the count check.
         If Me.ComboBox_Bazy_Wielofirmowosc.Items.Count > 0 Then

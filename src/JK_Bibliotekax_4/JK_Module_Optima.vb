@@ -2,7 +2,9 @@ Imports CDNBase, JK_Bibliotekax_4
 Imports JK_Bibliotekax_4.JK_TreeView
 Imports JK_Bibliotekax_4.JK_Funkcje_Graficzne
 
-Public Module Module_OPT
+Namespace Global.JK_Bibliotekax_4
+
+Public Module JK_Module_Optima
 
     Public JK_OPT_Application As New CDNBase.Application
     Public JK_OPT_Login
@@ -383,4 +385,104 @@ Public Module Module_OPT
     End Function
 
 
+    '*******************************************************************************
+    Public Class JK_OPT_Struktury_Ogolne
+        '*******************************************************************************
+        Public Enum JK_OPT_Oddaj_Kontrahenta_Szukaj_po_Enum
+            Szukaj_po_Nip = 0               'Tylko po NIP-ie
+            Szukaj_po_Nazwie_866 = 1        'Po NIP-ie, jak nie znaleziono to po akronimie
+            Szukaj_po_Akronimie = 2         'Po akronimie, jak nie znaleziono to po NIP-ie
+        End Enum
+
+        Public Enum JK_OPT_Oddaj_Kontrahenta_akcja_jak_nie_ma_Enum
+            Zakladac_kontrahenta_jak_nie_znajdzie = 0
+            Nie_zakladac_kontrahenta_jak_nie_znajdzie = 1
+        End Enum
+    End Class
+
+    '*******************************************************************************
+    Public Function JK_OPT_Odszukaj_Kontrahenta(ByVal _Login As Object, ByVal _Sesja As Object, ByVal _ISO_NIP As String, _
+                   ByVal _Szukaj_po As JK_OPT_Struktury_Ogolne.JK_OPT_Oddaj_Kontrahenta_Szukaj_po_Enum, _
+                   ByVal _Akcja As JK_OPT_Struktury_Ogolne.JK_OPT_Oddaj_Kontrahenta_akcja_jak_nie_ma_Enum, _
+                   ByVal _Dane_Podmiotu As JK_Struktury.Podmiot, ByVal _czy_Dodatkowe As Boolean) As Object
+        '*******************************************************************************
+        Dim _NIP As New JK_Struktury.Podmiot(True)
+        _NIP.NIP_rozbij_na_NIP_i_kraj(_ISO_NIP)
+
+        'Warunki wyszukiwania w kolejności trybu (puste pomijam)
+        Dim _Po_Nip As String = IIf(_NIP.Nip = "", "", "Knt_NipE='" & _NIP.Nip.Replace("'", "''") & "'")
+        Dim _Po_Kodzie As String = IIf(_Dane_Podmiotu.Kod.Trim = "", "", "Knt_Kod='" & _Dane_Podmiotu.Kod.Trim.Replace("'", "''") & "'")
+        Dim _Warunki() As String = {_Po_Nip}
+        If _Szukaj_po = JK_OPT_Struktury_Ogolne.JK_OPT_Oddaj_Kontrahenta_Szukaj_po_Enum.Szukaj_po_Nazwie_866 Then _Warunki = {_Po_Nip, _Po_Kodzie}
+        If _Szukaj_po = JK_OPT_Struktury_Ogolne.JK_OPT_Oddaj_Kontrahenta_Szukaj_po_Enum.Szukaj_po_Akronimie Then _Warunki = {_Po_Kodzie, _Po_Nip}
+
+        For Each _Warunek As String In _Warunki
+            If Not _Warunek = "" Then
+                Try
+                    Return _Sesja.CreateObject("CDN.Kontrahenci").Item(_Warunek)
+                Catch ex As Exception
+                    'Brak kontrahenta - szukam dalej
+                End Try
+            End If
+        Next
+
+        '---------------------------
+        'Nie znaleziono: nowy kontrahent albo !NIEOKREŚLONY!
+        Dim _Nazwa As String = _Dane_Podmiotu.Nazwa1 & _Dane_Podmiotu.Nazwa2 & _Dane_Podmiotu.Nazwa3
+        Dim _Dodatkowe As String = (_Dane_Podmiotu.Adres.Ulica & " " & _Dane_Podmiotu.Adres.KodPocztowy & " " & _Dane_Podmiotu.Adres.Miasto).Trim
+        If _Akcja = JK_OPT_Struktury_Ogolne.JK_OPT_Oddaj_Kontrahenta_akcja_jak_nie_ma_Enum.Zakladac_kontrahenta_jak_nie_znajdzie Then
+            Return JK_OPT_Dodaj_KNT(False, _czy_Dodatkowe, _Dodatkowe, _NIP.Nip, _Nazwa, _Dane_Podmiotu.Adres.KodPocztowy, _Dane_Podmiotu.Adres.Miasto, _Dane_Podmiotu.Adres.Ulica)
+        End If
+        Return JK_OPT_Uzyj_KNT_Nieokreslony(_czy_Dodatkowe, _Dodatkowe, _NIP.Nip, _Nazwa, _Dane_Podmiotu.Adres.KodPocztowy, _Dane_Podmiotu.Adres.Miasto, _Dane_Podmiotu.Adres.Ulica)
+    End Function
+
+    '*******************************************************************************
+    Public Sub JK_OPT_Podstaw_dane_Podmiotu_dla_VAT(ByVal _VAT As Object, ByVal _Dane_Podmiotu As JK_Struktury.Podmiot, ByVal _czy_Dodatkowe As Boolean)
+        '*******************************************************************************
+        'Dane kontrahenta z wiersza na zapis VAT (dla kontrahenta !NIEOKREŚLONY!)
+        _VAT.Nazwa1 = _Dane_Podmiotu.Nazwa1
+        _VAT.Nazwa2 = _Dane_Podmiotu.Nazwa2
+        _VAT.Nazwa3 = _Dane_Podmiotu.Nazwa3
+        _VAT.NipKraj = _Dane_Podmiotu.Nip_Kraj
+        _VAT.NipE = _Dane_Podmiotu.Nip.Replace(" ", "").Replace("-", "").Trim
+        If _czy_Dodatkowe Then
+            _VAT.Adres.Dodatkowe = (_Dane_Podmiotu.Adres.Ulica & " " & _Dane_Podmiotu.Adres.KodPocztowy & " " & _Dane_Podmiotu.Adres.Miasto).Trim
+        Else
+            _VAT.Adres.Ulica = _Dane_Podmiotu.Adres.Ulica.Trim
+            _VAT.Adres.KodPocztowyZKreska = _Dane_Podmiotu.Adres.KodPocztowy.Trim
+            _VAT.Adres.Miasto = _Dane_Podmiotu.Adres.Miasto.Trim
+        End If
+        _VAT.Adres.Kraj = _Dane_Podmiotu.Adres.Kraj.Trim
+    End Sub
+
+    '*******************************************************************************
+    Public Sub JK_OPT_Wielofirmowosc(ByVal _Form As Object, ByVal _Czy_Wszystkie As Boolean)
+        '*******************************************************************************
+        'Jedna firma (licencja do wersji 1) - lista baz bez zmian
+        If Module_JK_Licencja._Licencja_WersjaNr <= 1 Then Exit Sub
+
+        'Bazy wybrane w konfiguracji (Form2), jako "Baz_Nazwa;Baz_NazwaBazy"
+        Dim _Wybrane() As String = {}
+        If JK_Rejestry.Rejestr_Czy_jest("Wybrane bazy", False) Then _Wybrane = JK_Rejestry.Rejestr_Odczytaj("Wybrane bazy", False).ToString.Trim.Split("#"c)
+        _Form.ComboBox_Bazy_Wielofirmowosc.Items.Clear()
+        For Each _row As DataRow In Module_JK_Tabele.Tabela_Select("Baz_Nazwa, Baz_NazwaBazy", "CDN.Bazy", "(Baz_Nieaktywna = 0)", "Baz_Nazwa", True, 0).Rows
+            If _Czy_Wszystkie Or Array.IndexOf(_Wybrane, _row("Baz_Nazwa").ToString.Trim) > -1 Then
+                _Form.ComboBox_Bazy_Wielofirmowosc.Items.Add(_row("Baz_Nazwa").ToString.Trim & ";" & _row("Baz_NazwaBazy").ToString.Trim)
+            End If
+        Next
+        If _Form.ComboBox_Bazy_Wielofirmowosc.Items.Count > 0 Then _Form.ComboBox_Bazy_Wielofirmowosc.SelectedIndex = 0
+    End Sub
+
+    '*******************************************************************************
+    Public Sub Wylogowanie(ByVal _Login As Object, ByVal _Czy_Komunikat As Boolean)
+        '*******************************************************************************
+        'Koniec pracy z Optimą: zwalniam sesję i logowanie (Nothing = bieżące logowanie)
+        JK_OPT_Sesja = Nothing
+        JK_OPT_Login = Nothing
+        JK_OPT_Nieokreslony = Nothing
+        Form_Status_Dodaj_Opis("Wylogowano z Optimy.")
+    End Sub
+
 End Module
+
+End Namespace
