@@ -45,7 +45,10 @@ case "${1:-test}" in
     runner=$(ls ~/.nuget/packages/xunit.runner.console/2.9.3/tools/net452/xunit.console.exe)
     export HOME=$(mktemp -d)     # testy nie ruszają ustawień użytkownika (rejestr Mono: ~/.mono/registry)
     ustawienia
-    xvfb-run -a mono "$runner" tests/bin/Debug/net48/JKImportVAT3.Tests.dll -noshadow -parallel none
+    wyniki=$(mktemp)
+    xvfb-run -a mono "$runner" tests/bin/Debug/net48/JKImportVAT3.Tests.dll -noshadow -parallel none | tee "$wyniki"
+    read -r t e f <<< "$(grep -o 'Total: [0-9]*, Errors: [0-9]*, Failed: [0-9]*' "$wyniki" | tail -1 | tr -dc '0-9 ')"
+    echo "$((t - e - f)) passed, $((e + f)) failed"
     ;;
   start)
     ustawienia

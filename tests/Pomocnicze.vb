@@ -125,6 +125,7 @@ Public Class Odpowiadacz
 
     Public Teksty As New List(Of String)
     Public Przyciski As New Queue(Of Integer)
+    Public Okna As New Dictionary(Of Type, Func(Of Form, Boolean))  'co zrobić w oknie modalnym danego typu (True - zrobione)
     Private Pliki As New Dictionary(Of FileDialog, String)
     Private WithEvents Zegar As New Timer With {.Interval = 50, .Enabled = True}
 
@@ -142,6 +143,9 @@ Public Class Odpowiadacz
         For Each k In Application.OpenForms.OfType(Of JK_Form_Komunikat).Where(Function(x) x.Visible).ToList
             Teksty.Add(k.Etykieta.Text)
             If If(Przyciski.Count > 0, Przyciski.Dequeue, 1) = 2 Then k.Przycisk2.PerformClick() Else k.Przycisk1.PerformClick()
+        Next
+        For Each o In Application.OpenForms.Cast(Of Form).Where(Function(x) x.Visible And Okna.ContainsKey(x.GetType)).ToList
+            If Okna(o.GetType)(o) Then Okna.Remove(o.GetType)
         Next
         For Each p In Pliki.ToList
             If CType(Pole(p.Key, "form"), Form).Visible Then
