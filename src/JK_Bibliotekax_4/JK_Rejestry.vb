@@ -4,7 +4,7 @@ Namespace Global.JK_Bibliotekax_4
 
     '-----------------------------------------------------------------------
     ' Ustawienia programu: jeden klucz rejestru Software\JK\JK_ImportVAT3
-    ' (pod Mono: pliki w ~/.mono/registry albo w $MONO_REGISTRY_PATH)
+    ' (pod Mono: pliki w ~/.mono/registry)
     '-----------------------------------------------------------------------
     Public Module JK_Rejestry
 
