@@ -15,6 +15,7 @@ Public MustInherit Class Test_Bazowy
     Protected Odpowiedzi As New Odpowiadacz
 
     Protected Sub New()
+        Microsoft.Win32.Registry.CurrentUser.DeleteSubKeyTree("Software\JK\JK_ImportVAT3", False)
         For Each v In XDocument.Load(Path.Combine(Repo, "src", "Ustawienia", "values.xml")).Root.Elements
             JK_Rejestry.Rejestr_Zapisz(v.@name, v.Value, False)
         Next
