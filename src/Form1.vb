@@ -87,6 +87,7 @@ Partial Public Class Form1
 
         f.SS_Dolny.Visible = False
 
+        ' The base list follows the bases chosen in the configuration window.
         JK_OPT_Wielofirmowosc(Me, False)
 
         ' Setting SelectedIndex to 0 on an empty list would throw, hence the count check.
