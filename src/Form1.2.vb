@@ -63,11 +63,10 @@ Partial Public Class Form1
                     For Each _kol As String In __Podmiot_pom
                         __Podmiot_Kod_Wartosc &= " " & If(r(_kol), "").ToString.Trim
                     Next
-                    ' The code is the mapped columns joined with spaces, cut to 20 characters and
-                    ' then trimmed. The leading space counts toward the limit. For example, "ABC"
-                    ' and "12345678901234567890" give " ABC 12345678901234567890", cut to " ABC
-                    ' 123456789012345" and trimmed to "ABC 123456789012345".
-                    __Podmiot_Kod_Wartosc = Mid(__Podmiot_Kod_Wartosc, 1, 20).Trim
+                    ' The code is the mapped columns joined with spaces, trimmed, cut to 20
+                    ' characters and trimmed again. For example, "ABC" and "12345678901234567890"
+                    ' give "ABC 12345678901234567890", cut to "ABC 1234567890123456".
+                    __Podmiot_Kod_Wartosc = Mid(__Podmiot_Kod_Wartosc.Trim, 1, 20).Trim
                 Catch ex As Exception
                     Form_Status_Dodaj_Opis("#CBłąd w zapisie konfiguracji pola: Podmiot; " & ex.Message, False, "", False, False)
                 End Try
@@ -119,11 +118,20 @@ Partial Public Class Form1
                             DuplikatVATEx = ""
                             ' The duplicate check runs only when configured as "TAK". An empty
                             ' result means no duplicate. Otherwise the result is used as an ID
-                            ' list inside an SQL IN clause below.
-                            If __SprawdzDuplikatVATEx.Trim.ToUpper = "TAK" Then DuplikatVATEx = VAT.SprawdzDuplikatVATEx(0)
+                            ' list inside an SQL IN clause below. A failed check is handled as for
+                            ' the last record: the record counts as a duplicate.
+                            If __SprawdzDuplikatVATEx.Trim.ToUpper = "TAK" Then
+                                Try
+                                    DuplikatVATEx = VAT.SprawdzDuplikatVATEx(0)
+                                Catch ex As Exception
+                                    DuplikatVATEx = VAT.ID
+                                    Form_Status_Dodaj_Opis("#CBłąd kontroli duplikatów zapisu VAT! - (" & VAT.Dokument & ")", False, "", False, False)
+                                End Try
+                            End If
                             '--------------------------------------------------------------
-                            i_Il_Doc2 += 1
                             If DuplikatVATEx = "" Then
+                                ' Only records to be saved count toward the batch.
+                                i_Il_Doc2 += 1
                                 If i_Il_Doc2 >= Co_Ile_Logowac_Rekord Then
                                     Try
                                         '--------------------------------------------------------------
@@ -146,7 +154,8 @@ Partial Public Class Form1
                             Else
                                 ' Reads the number and document of the existing records reported
                                 ' as duplicates, so they can be listed in the log. The duplicate
-                                ' record itself is not saved here.
+                                ' record itself is taken out of the session, so no Save writes it.
+                                JK_OPT_Sesja.CreateObject("CDN.RejestryVat").Delete(VAT)
                                 Dim t_dok As DataTable = Tabela_Select("VaN_Lp, VaN_Dokument", "cdn.VatNag", "VaN_VaNID in (" & DuplikatVATEx & ")", "", False, 0)
                                 Dim t_lp As String = ""
                                 For Each _row_x As DataRow In t_dok.Rows
@@ -281,10 +290,10 @@ Partial Public Class Form1
                                         Not (rx(1).ToString.Trim.ToUpper = "") Then
                                         ' Column 0 of the mapping is compared case-insensitively
                                         ' with the row value. On a match, the payment form is
-                                        ' looked up by the row's own value, with quotes doubled.
+                                        ' looked up by the mapped name (column 1), with quotes doubled.
                                         If rx(0).ToString.Trim.Trim.ToUpper = (If(r(__Forma_Platnosci), "").ToString).Trim.ToUpper Then
                                             Try
-                                                VAT.FormaPlatnosci = JK_OPT_Sesja.CreateObject("CDN.FormyPlatnosci").Item("FPl_Nazwa='" & r(__Forma_Platnosci).ToString.Replace("'", "''") & "'")
+                                                VAT.FormaPlatnosci = JK_OPT_Sesja.CreateObject("CDN.FormyPlatnosci").Item("FPl_Nazwa='" & rx(1).ToString.Trim.Replace("'", "''") & "'")
                                             Catch ex As Exception
                                                 Form_Status_Dodaj_Opis("#PBłędna forma płatności (nie ustawiono mapowania) użyję PRZELEW zamiast: " & r(__Forma_Platnosci), False, "", False, False)
                                                 VAT.FormaPlatnosci = JK_OPT_Sesja.CreateObject("CDN.FormyPlatnosci").Item("FPl_Nazwa='przelew'")
@@ -375,12 +384,12 @@ Partial Public Class Form1
                         '-- Sposób rozliczenia [ sponker krajowa, eksport ]
                         If Not __Sposob_rozliczenia.Trim.ToUpper = "BRAK" Then
                             Dim t__Sposob_rozliczenia As String = ""
-                            ' An "@" prefix means a fixed value. Otherwise the row value is
-                            ' upper-cased and each mapping pair is applied with Replace. That
-                            ' replaces substrings, so one pair can also change part of a longer
-                            ' value.
+                            ' An "@" prefix means a fixed value, upper-cased. Otherwise the row
+                            ' value is upper-cased and each mapping pair is applied with Replace.
+                            ' That replaces substrings, so one pair can also change part of a
+                            ' longer value.
                             If Mid(__Sposob_rozliczenia.Trim.ToUpper, 1, 1) = "@" Then
-                                t__Sposob_rozliczenia = Mid(__Sposob_rozliczenia, 2)
+                                t__Sposob_rozliczenia = Mid(__Sposob_rozliczenia, 2).ToUpper
                             Else
                                 t__Sposob_rozliczenia = (r(__Sposob_rozliczenia).ToString.ToUpper & "")
                                 For Each rx In __Sposob_rozliczenia_Mapowanie
@@ -542,12 +551,8 @@ Partial Public Class Form1
                         If Not __Korekta.Trim.ToUpper = "BRAK" Then
                             ' "TAK" or "1" marks a correction, and any other value clears the
                             ' flag. Without a mapped column, a negative net total marks the record
-                            ' as a correction.
+                            ' as a correction, once the amount lines are added (below).
                             VAT.Korekta = IIf((r(__Korekta).ToString.ToUpper & "") = "TAK", 1, IIf((r(__Korekta).ToString.ToUpper & "") = "1", 1, 0))
-                        Else
-                            If VAT.RazemNetto < 0 Then
-                                VAT.Korekta = (1)
-                            End If
                         End If
 
                         ' A mapped correction number overrides the flag above. A non-empty number
@@ -598,6 +603,12 @@ Partial Public Class Form1
                     ' The transport amount (-99) is added on its own, whichever of the branches
                     ' above ran.
                     If Not __NETTOWal_Transport.Trim.ToUpper = "BRAK" Then If CDbl((r(__NETTOWal_Transport)).ToString.Trim.Replace(".", ",")) <> 0 Then Dodaj_Element(-99, VAT, r)
+                    'KOREKTA
+                    ' Without a mapped correction column or number, a negative net total of the
+                    ' lines added so far marks the record as a correction.
+                    If __Korekta.Trim.ToUpper = "BRAK" And __Korekta_Numer.Trim.ToUpper = "BRAK" Then
+                        VAT.Korekta = IIf(VAT.RazemNetto < 0, 1, 0)
+                    End If
 
                     '--------------------------------------------------------------
                     If Not __JPK_V7_GTU.Trim.ToUpper = "BRAK" Then
@@ -663,11 +674,16 @@ Partial Public Class Form1
                 '--------------------------------------------------------------
                 If DuplikatVATEx = "" Then
                     ' The last record is saved regardless of the batch counter, which would
-                    ' otherwise leave a partly filled batch unsaved.
-                    JK_OPT_Sesja.Save()
-                    JK_Redukuj_Pamiec()
-                    '--------------------------------------------------------------
-                    Form_Status_Dodaj_Opis("#ZZapisano dokument - (" & VAT.Dokument & ")", False, "", False, False)
+                    ' otherwise leave a partly filled batch unsaved. A failed Save is reported and
+                    ' the logout below still runs.
+                    Try
+                        JK_OPT_Sesja.Save()
+                        JK_Redukuj_Pamiec()
+                        '--------------------------------------------------------------
+                        Form_Status_Dodaj_Opis("#ZZapisano dokument - (" & VAT.Dokument & ")", False, "", False, False)
+                    Catch ex As Exception
+                        Form_Status_Dodaj_Opis("#CBłąd generowania zapisu VAT! (Sesja.Save) " & vbNewLine & ex.Message, False, "", False, False)
+                    End Try
                 Else
                     Dim t_dok As DataTable = Tabela_Select("VaN_Lp, VaN_Dokument", "cdn.VatNag", "VaN_VaNID in (" & DuplikatVATEx & ")", "", False, 0)
                     Dim t_lp As String = ""
@@ -677,6 +693,13 @@ Partial Public Class Form1
                     Next
                     Form_Status_Dodaj_Opis("#NBłąd generowania zapisu VAT! - (" & VAT.Dokument & ") duplikacja z dokumentem(ami): " & t_lp, False, "", False, False)
                     '--------------------------------------------------------------
+                    ' The duplicate leaves the session; the rest of a partly filled batch is saved.
+                    JK_OPT_Sesja.CreateObject("CDN.RejestryVat").Delete(VAT)
+                    Try
+                        JK_OPT_Sesja.Save()
+                    Catch ex As Exception
+                        Form_Status_Dodaj_Opis("#CBłąd generowania zapisu VAT! (Sesja.Save) " & vbNewLine & ex.Message, False, "", False, False)
+                    End Try
                     JK_Redukuj_Pamiec()
                 End If
             End If

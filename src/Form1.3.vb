@@ -137,10 +137,10 @@ Partial Public Class Form1
                 Case 0 ' VAT 0 !!!
                     ' The loop body always ends in Exit Do, so it runs exactly once.
                     Do
-                        ' Flag 4 here comes from an NP rate parsed above. The rate column is read
-                        ' again to pick the NP or ZW column set.
+                        ' Flag 4 here comes from an NP rate parsed above. The rate (the fixed "@"
+                        ' value or the rate column) is read again to pick the NP or ZW column set.
                         If RElementy.Flaga = 4 Then
-                            If pom_tab_TraNag_row(__STAWKA_VAT).ToString.Trim.ToUpper = "NP" Then
+                            If If(Mid(__STAWKA_VAT.Trim, 1, 1) = "@", Mid(__STAWKA_VAT, 2), pom_tab_TraNag_row(__STAWKA_VAT).ToString).Trim.ToUpper = "NP" Then
                                 If __NETTOWal_NP.Trim.ToUpper <> "BRAK" Then
                                     RElementy.Netto = (pom_tab_TraNag_row(__NETTOWal_NP) & "").ToString.Replace(".", ",")
                                 End If

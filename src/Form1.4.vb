@@ -44,8 +44,9 @@ Partial Public Class Form1
 
             Try
 
-                ' This order stays in effect when __Sortowanie is not one of 1 to 4.
-                Dim order_by As String = Podmiot.Trim & IIf(Podmiot.Trim <> "", ",", "") & numer_pr_kor.Trim
+                ' This order stays in effect when __Sortowanie is not one of 1 to 4. A comma joins
+                ' only keys that are there, so an unmapped number column leaves none dangling.
+                Dim order_by As String = Podmiot.Trim & IIf(Podmiot.Trim <> "" And numer_pr_kor.Trim <> "", ",", "") & numer_pr_kor.Trim
 
                 Dim data As String = ""
 
@@ -58,17 +59,17 @@ Partial Public Class Form1
                 'Sortowanie wg. kursora
                 Select Case __Sortowanie
                     Case "1"
-                        order_by = Podmiot.Trim & IIf(Podmiot.Trim <> "", ",", "") & numer_pr_kor.Trim
+                        order_by = Podmiot.Trim & IIf(Podmiot.Trim <> "" And numer_pr_kor.Trim <> "", ",", "") & numer_pr_kor.Trim
 
                     Case "2"
-                        order_by = numer_pr_kor.Trim & IIf(Podmiot.Trim <> "", "," & Podmiot.Trim, "")
+                        order_by = numer_pr_kor.Trim & IIf(Podmiot.Trim <> "" And numer_pr_kor.Trim <> "", ",", "") & Podmiot.Trim
 
                     Case "3"
                         ' Options 3 and 4 sort by the date column first.
-                        order_by = data & "," & numer_pr_kor.Trim & IIf(Podmiot.Trim <> "", "," & Podmiot.Trim, "")
+                        order_by = data & IIf(numer_pr_kor.Trim <> "", "," & numer_pr_kor.Trim, "") & IIf(Podmiot.Trim <> "", "," & Podmiot.Trim, "")
 
                     Case "4"
-                        order_by = data & "," & Podmiot.Trim & IIf(Podmiot.Trim <> "", ",", "") & numer_pr_kor.Trim
+                        order_by = data & IIf(Podmiot.Trim <> "", "," & Podmiot.Trim, "") & IIf(numer_pr_kor.Trim <> "", "," & numer_pr_kor.Trim, "")
                 End Select
 
                 order_by = order_by
@@ -126,6 +127,7 @@ Partial Public Class Form1
                 Button_Zapisz.Enabled = True
 
             Catch ex As Exception
+                excelConnection.Dispose()
                 Call JK_Komunikat(1, 20, "Błąd", "Zapytanie SQL:|" & komenda_inserta_Detal & "||" & ex.Message & "|||Prawdopodobnie błędnie określono parametry w konfiguracji!", "", 1, "", 0, True, -1, DialogResult.OK, -1, "", 0, Nothing)
             End Try
 

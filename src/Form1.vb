@@ -86,6 +86,7 @@ Partial Public Class Form1
         f.ShowDialog(Me)
 
         f.SS_Dolny.Visible = False
+        f.Dispose()
 
         ' The base list follows the bases chosen in the configuration window.
         JK_OPT_Wielofirmowosc(Me, False)

@@ -242,7 +242,7 @@ Public Class Form2
     ''' </summary>
     Private Sub Doczytaj_Brakujace_Parametry()
         For Each Par_Dodatkowy In MyApp_Par_Dodatkowe.Par_Dodatkowe
-            Dim DTx As DataTable = Tabela_Select("*", "JK_ImportVAT3_KNF", "JK_ImportVAT3_KNF_KNT = '" & DGV.SelectedRows(0).Cells("DGV_Baza").Value.ToString.Trim.Replace("'", "''") & "' and JK_ImportVAT3_KNF_Opis = N'" & Par_Dodatkowy.Opis.Replace("'", "''") & "' ", "", True, 0)
+            Dim DTx As DataTable = Tabela_Select("*", "JK_ImportVAT3_KNF", "JK_ImportVAT3_KNF_KNT = N'" & DGV.SelectedRows(0).Cells("DGV_Baza").Value.ToString.Trim.Replace("'", "''") & "' and JK_ImportVAT3_KNF_Opis = N'" & Par_Dodatkowy.Opis.Replace("'", "''") & "' ", "", True, 0)
             If DTx.Rows.Count = 0 Then
                 Dim Polecenie_Bez_wartosci As String = "insert into JK_ImportVAT3_KNF (JK_ImportVAT3_KNF_KNT, JK_ImportVAT3_KNF_Opis, JK_ImportVAT3_KNF_Sprzedaz, JK_ImportVAT3_KNF_Zakup, JK_ImportVAT3_KNF_String) values (N'" & DGV.SelectedRows(0).Cells("DGV_Baza").Value.ToString.Trim.Replace("'", "''") & "',N'"
                 Dim Polecenie_Z_wartoscia As String = ",0)" & Chr(13) & Chr(10) & Chr(13) & Chr(10)

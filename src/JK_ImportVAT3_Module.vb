@@ -295,7 +295,7 @@ Module JK_ImportVAT3_Module
 
             ' The client key is the text before the first ';' of the selected base. Single quotes
             ' are doubled because the key is placed inside a SQL string literal.
-            Dim DatatableImportVAT3 As DataTable = JK_Bibliotekax_4.Tabela_Select("*", "JK_ImportVAT3_KNF", "JK_ImportVAT3_KNF_KNT = '" & Form1.ComboBox_Bazy_Wielofirmowosc.Text.Split(CChar(";"))(0).Replace("'", "''") & "'", "", True, 0)
+            Dim DatatableImportVAT3 As DataTable = JK_Bibliotekax_4.Tabela_Select("*", "JK_ImportVAT3_KNF", "JK_ImportVAT3_KNF_KNT = N'" & Form1.ComboBox_Bazy_Wielofirmowosc.Text.Split(CChar(";"))(0).Replace("'", "''") & "'", "", True, 0)
 
 
             ' With no rows for this client, nothing would be assigned and old values would stay in

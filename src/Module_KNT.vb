@@ -44,7 +44,7 @@ Module Module_KNT
 
         ' The client key is the combo text before the first ";", so "ABC;Firma" selects rows
         ' for "ABC". Single quotes are doubled to keep the value inside the SQL literal.
-        Dim tabela_KNF As DataTable = Tabela_Select("*", "JK_ImportVAT3_KNF", "JK_ImportVAT3_KNF_KNT = '" & Form1.ComboBox_Bazy_Wielofirmowosc.Text.Split(";")(0).Replace("'", "''") & "'")
+        Dim tabela_KNF As DataTable = Tabela_Select("*", "JK_ImportVAT3_KNF", "JK_ImportVAT3_KNF_KNT = N'" & Form1.ComboBox_Bazy_Wielofirmowosc.Text.Split(";")(0).Replace("'", "''") & "'")
         If tabela_KNF.Rows.Count = 0 Then
             JK_Komunikat(_Tlo.Błąd, _Ikona.Ostrzeżenie, "Błąd", "|||Prawdopodobnie błędnie określono parametry w konfiguracji bazy klienta!")
             Return False
@@ -289,7 +289,7 @@ Module Module_KNT
                 'Robimy podmiot
                 rKontrahent = Podmioty.addNew
 
-                Dim tablica_krajow_UE() As String = {"AT", "BE", "CY", "CZ", "DK", "EE", "FI", "FR", "EL", "ES", "NL", "IE", "LT", "LU", "LV", "MT", "DE", "PL", "PT", "SK", "SI", "SE", "HU", "GB", "IT"}, __Nip_ISO_Pom As String = ""
+                Dim tablica_krajow_UE() As String = {"AT", "BE", "CY", "CZ", "DK", "EE", "FI", "FR", "EL", "ES", "NL", "IE", "LT", "LU", "LV", "MT", "DE", "PL", "PT", "SK", "SI", "SE", "HU", "IT", "RO", "BG", "HR"}, __Nip_ISO_Pom As String = ""
                 If __Nip_ISO.Trim <> "" Then
                     ' A value starting with "@" is a fixed code for every row, so "@DE" gives
                     ' "DE". Any other value names the column that holds the code.
@@ -395,6 +395,12 @@ Module Module_KNT
         rKontrahent = sesja_KNT.CreateObject("CDN.Kontrahenci").Item("Knt_Kod='!NIEOKREŚLONY!'")
 
         rKontrahent.KrajISO = __Nip_ISO
+        ' As in Dodaj_KNT: "@DE" is a fixed code, any other value names the column with the code.
+        If Mid(__Nip_ISO, 1, 1) = "@" Then
+            rKontrahent.KrajISO = Mid(__Nip_ISO, 2)
+        ElseIf __Nip_ISO.Trim <> "" Then
+            rKontrahent.KrajISO = (pom_tab_TraNag_row(__Nip_ISO) & "").ToString.Trim.ToUpper
+        End If
 
         ' Unlike Dodaj_KNT, the NIP is not uppercased here.
         rKontrahent.NipE = (pom_tab_TraNag_row(__Nip) & "").ToString.Replace(" ", "").Replace("-", "").Trim

@@ -101,6 +101,12 @@ Namespace CDNBase
             Return o
         End Function
 
+        ' Takes a new object out of the session, with its lines and attributes: Save does not write it.
+        Public Sub Delete(ByVal _Obiekt As Object)
+            Nowe.Remove(_Obiekt)
+            Sesja.Do_Zapisu.RemoveAll(Function(o) o Is _Obiekt OrElse o.Rodzic Is _Obiekt)
+        End Sub
+
         Private Function Nowy() As Obiekt
             Dim o As Obiekt = Activator.CreateInstance(Typ)
             o.Sesja = Sesja

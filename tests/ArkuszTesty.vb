@@ -75,6 +75,20 @@ Public Class ArkuszTesty
         Assert.Equal(kolejnosc, String.Join(" ", JK_ImportVAT3_Module._DataTable.AsEnumerable.Select(Function(r) r("Numer").ToString)))
     End Sub
 
+    <Theory>
+    <InlineData("1", "A B C")>
+    <InlineData("2", "A B C")>
+    <InlineData("3", "C B A")>
+    <InlineData("4", "C B A")>
+    Public Sub Sortowanie_bez_kolumny_numeru(sortowanie As String, kolejnosc As String)
+        JK_Rejestry.Rejestr_Zapisz("Sortowanie dokumentów <1 - KNT+DOK, 2 - DOK+KNT, 3 - D.OPER+DOK+KNT, 4 - D.OPER+KNT+DOK", sortowanie, False)
+        JK_Rejestry.Rejestr_Zapisz("Numer dok przychody", "BRAK", False)
+        Dim f = Okno()
+        Wczytaj(f, Xlsx("Arkusz1", Naglowek, Wiersz("B", "", #1/2/2024#), Wiersz("A", "", #1/3/2024#), Wiersz("C", "", #1/1/2024#)), "Arkusz1$")
+        Assert.Equal("Wczytano rekordów: 3", Odpowiedzi.Teksty.Last)
+        Assert.Equal(kolejnosc, String.Join(" ", JK_ImportVAT3_Module._DataTable.AsEnumerable.Select(Function(r) r("Kontrahent").ToString)))
+    End Sub
+
     <Fact>
     Public Sub Kolumna_ktorej_nie_ma_w_arkuszu()
         JK_Rejestry.Rejestr_Zapisz("Podmiot", "Odbiorca", False)

@@ -68,6 +68,25 @@ Public Class ImportTesty
         Assert.Contains("duplikacja z dokumentem(ami): Lp VAT2: 3 dokument: FV/3", Log())
     End Sub
 
+    ''' <summary>Zapis co kilka dokumentów: duplikat nie trafia do bazy i nie gubi reszty partii</summary>
+    <Theory>
+    <InlineData("2", "FV/1 FV/4 FV/5 FV/2 FV/6", "FV/1 FV/2 FV/3 FV/4 FV/5 FV/6")>
+    <InlineData("3", "FV/1 FV/4 FV/2 FV/5 FV/1", "FV/1 FV/2 FV/3 FV/4 FV/5")>
+    Public Sub Zapis_partiami_z_duplikatami(co_ile As String, numery As String, zapisane As String)
+        Dim f = Okno()
+        Wczytaj(f, Sprzedaz(), "Arkusz1$")
+        Importuj(f)
+        JK_Rejestry.Rejestr_Zapisz("Co ile dokumentów zapisywać do bazy", co_ile, False)
+        'kolejność wierszy jak w arkuszu: sortowanie po dacie operacji
+        JK_Rejestry.Rejestr_Zapisz("Sortowanie dokumentów <1 - KNT+DOK, 2 - DOK+KNT, 3 - D.OPER+DOK+KNT, 4 - D.OPER+KNT+DOK", "3", False)
+        Dim wiersze = numery.Split(" "c).Select(Function(n, i) If(n = "FV/2",
+            New Object() {"BETA", "Beta S.A.", "7740001454", "", "", "", n, #1/16/2024#, #2/1/2024#.AddDays(i), #1/30/2024#, "gotówka", 500, 115, 0, 0, ""},
+            New Object() {"ALFA", "Alfa Sp. z o.o.", "526-025-02-74", "", "", "", n, #1/15/2024#, #2/1/2024#.AddDays(i), #1/29/2024#, "przelew", 1000, 230, 0, 0, ""}))
+        Wczytaj(f, Xlsx("Arkusz1", {Naglowek}.Concat(wiersze).ToArray), "Arkusz1$")
+        Importuj(f)
+        Assert.Equal(zapisane, Jedna("select string_agg(VaN_Dokument, ' ' order by VaN_Dokument) from cdn.VatNag"))
+    End Sub
+
     <Fact>
     Public Sub Import_zakupu_stala_data_rodzaj_zakupu_i_odliczenia()
         Tylko_Kolumny_Podstawowe("Rodzaj_zakupu", "Rodzaj", "ODLICZENIA_VAT", "Odliczenia")
@@ -102,23 +121,50 @@ Public Class ImportTesty
             {"ALFA", "5260250274", "A/1", #1/2/2024#, #1/2/2024#, 100, 23, "0.23"},
             {"ALFA", "5260250274", "A/2", #1/2/2024#, #1/2/2024#, 100, 8, "8%"},
             {"ALFA", "5260250274", "A/3", #1/2/2024#, #1/2/2024#, 100, 0, "NP"},
-            {"ALFA", "5260250274", "A/4", #1/2/2024#, #1/2/2024#, 100, 0, "ZW"}), "Arkusz1$")
+            {"ALFA", "5260250274", "A/4", #1/2/2024#, #1/2/2024#, 100, 0, "ZW"},
+            {"ALFA", "5260250274", "A/5", #1/2/2024#, #1/2/2024#, -100, -23, "23%"}), "Arkusz1$")
         Importuj(f)
-        Assert.Equal("A/1:23:2 A/2:8:2 A/3:0:4 A/4:0:1", String.Join(" ", Sql("select VaN_Dokument, VaT_Stawka, VaT_Flaga from cdn.VatTab join cdn.VatNag on VaN_VaNID = VaT_VaNID order by VaN_Dokument").AsEnumerable.Select(Function(r) r(0) & ":" & CDbl(r(1)) & ":" & r(2))))
+        'bez kolumny korekty: ujemna suma netto pozycji oznacza korektę
+        Assert.Equal("A/5", Jedna("select string_agg(VaN_Dokument, ' ') from cdn.VatNag where VaN_Korekta = 1"))
+        Assert.Equal("A/1:23:2 A/2:8:2 A/3:0:4 A/4:0:1 A/5:23:2", String.Join(" ", Sql("select VaN_Dokument, VaT_Stawka, VaT_Flaga from cdn.VatTab join cdn.VatNag on VaN_VaNID = VaT_VaNID order by VaN_Dokument").AsEnumerable.Select(Function(r) r(0) & ":" & CDbl(r(1)) & ":" & r(2))))
+    End Sub
+
+    <Fact>
+    Public Sub Stale_wartosci_rozliczenie_i_stawka_NP()
+        Tylko_Kolumny_Podstawowe("Sposob_rozliczenia", "@eksport/import", "STAWKA_VAT", "@NP", "NETTOWal_23", "BRAK", "VATWal_23", "BRAK", "NETTOWal_0", "Netto", "NETTOWal_NP", "Netto")
+        Dim f = Okno()
+        Wczytaj(f, Xlsx("Arkusz1", {"Kontrahent", "NIP", "Numer", "Data wystawienia", "Data sprzedaży", "Netto"},
+            {"ALFA", "5260250274", "C/1", #1/2/2024#, #1/2/2024#, 100}), "Arkusz1$")
+        Importuj(f)
+        Assert.Equal(1, Jedna("select VaN_Export from cdn.VatNag"))
+        'pozycja stawki 0 ze stałą stawką NP bierze kwotę z kolumny NP, jak pozycja NP
+        Assert.Equal("0:4:100,00 0:4:100,00", String.Join(" ", Sql("select VaT_Stawka, VaT_Flaga, VaT_Netto from cdn.VatTab").AsEnumerable.Select(Function(r) CDbl(r(0)) & ":" & r(1) & ":" & r(2))))
+    End Sub
+
+    <Fact>
+    Public Sub Kontrahent_NIEOKRESLONY_z_biezacego_logowania_z_jednym_adresem()
+        Dim f = Okno()
+        JK_Module_Optima.JK_CDN_LogowanieAutomatyczne("KH", f.ComboBox_Bazy_Wielofirmowosc)
+        JK_Module_Optima.JK_OPT_Uzyj_KNT_Nieokreslony(False, "", "", "Alfa", "00-850", "Warszawa", "ul. Prosta 1")
+        Dim k = JK_Module_Optima.JK_OPT_Uzyj_KNT_Nieokreslony(True, "Płock, ul. Długa 5", "", "Beta", "", "", "")
+        Assert.Equal("||Płock, ul. Długa 5", k.Adres.Ulica & "|" & k.Adres.Miasto & "|" & k.Adres.Dodatkowe)
+        JK_Module_Optima.JK_CDN_LogowanieAutomatyczne("KH", f.ComboBox_Bazy_Wielofirmowosc)
+        Assert.NotSame(k, JK_Module_Optima.JK_OPT_Uzyj_KNT_Nieokreslony(False, "", "", "Gamma", "", "", ""))
     End Sub
 
     <Fact>
     Public Sub Zasady_naglowka_rozliczenie_platnosc_korekta_GTU()
         Tylko_Kolumny_Podstawowe("Sposob_rozliczenia", "Rozliczenie", "Sposob_rozliczenia_Mapowanie", "WDT#Z obszaru UE", "Forma_Platnosci", "Forma płatności",
-            "Forma_Platnosci_Mapowanie", "przelew#przelew;czek#czek", "Korekta", "Korekta", "Korekta_Numer", "Do", "JPK_V7_GTU", "GTU", "Termin_Data", "Termin")
+            "Forma_Platnosci_Mapowanie", "przelew#przelew;czek#czek;blik#gotówka", "Korekta", "Korekta", "Korekta_Numer", "Do", "JPK_V7_GTU", "GTU", "Termin_Data", "Termin")
         Dim f = Okno()
         Wczytaj(f, Xlsx("Arkusz1", {"Kontrahent", "NIP", "Numer", "Data wystawienia", "Data sprzedaży", "Termin", "Netto 23", "VAT 23", "Forma płatności", "Rozliczenie", "Korekta", "Do", "GTU"},
             {"ALFA", "5260250274", "B/1", #1/2/2024#, #1/2/2024#, #1/9/2024#, 100, 23, "przelew", "krajowa", "NIE", "", "1;GTU_12"},
             {"ALFA", "5260250274", "B/2", #1/2/2024#, #1/2/2024#, #1/9/2024#, 100, 23, "karta", "eksport/import", "TAK", "B/1", ""},
-            {"ALFA", "5260250274", "B/3", #1/2/2024#, #1/2/2024#, #1/9/2024#, -100, -23, "czek", "wdt", "1", "", ""}), "Arkusz1$")
+            {"ALFA", "5260250274", "B/3", #1/2/2024#, #1/2/2024#, #1/9/2024#, -100, -23, "czek", "wdt", "1", "", ""},
+            {"ALFA", "5260250274", "B/4", #1/2/2024#, #1/2/2024#, #1/9/2024#, 100, 23, "blik", "krajowa", "NIE", "", ""}), "Arkusz1$")
         Importuj(f)
-        'numer korekty, gdy jest kolumna, rozstrzyga o fladze korekty
-        Assert.Equal("B/1:0:przelew:0: B/2:1:przelew:1:B/1 B/3:3:przelew:0:", String.Join(" ", Sql("select VaN_Dokument, VaN_Export, FPl_Nazwa, VaN_Korekta, VaN_KorektaDo from cdn.VatNag join cdn.FormyPlatnosci on VaN_FPlId = FPl_FPlId order by VaN_Dokument").AsEnumerable.Select(Function(r) String.Join(":", r.ItemArray))))
+        'numer korekty, gdy jest kolumna, rozstrzyga o fladze korekty; forma płatności z mapowania
+        Assert.Equal("B/1:0:przelew:0: B/2:1:przelew:1:B/1 B/3:3:przelew:0: B/4:0:gotówka:0:", String.Join(" ", Sql("select VaN_Dokument, VaN_Export, FPl_Nazwa, VaN_Korekta, VaN_KorektaDo from cdn.VatNag join cdn.FormyPlatnosci on VaN_FPlId = FPl_FPlId order by VaN_Dokument").AsEnumerable.Select(Function(r) String.Join(":", r.ItemArray))))
         Assert.Equal("GTU_01 GTU_12", String.Join(" ", Sql("select VKJ_Kod from cdn.VatKodyJPK order by VKJ_Kod").AsEnumerable.Select(Function(r) r(0))))
         Assert.Contains("Błędna forma płatności (nie ustawiono mapowania) użyję PRZELEW zamiast: karta", Log())
         Assert.Contains("Błędna forma płatności (nie ustawiono mapowania) użyję PRZELEW zamiast: czek", Log())

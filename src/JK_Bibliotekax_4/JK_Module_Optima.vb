@@ -10,7 +10,8 @@ Public Module JK_Module_Optima
     Public JK_OPT_Login
     Public JK_OPT_Sesja
     ''' <summary>
-    ''' This stays Nothing until the first fallback use, and is then reused by every later call.
+    ''' This stays Nothing until the first fallback use, and is then reused by every later call
+    ''' until the next login or logout.
     ''' </summary>
     Public JK_OPT_Nieokreslony = Nothing
 
@@ -61,8 +62,9 @@ Public Module JK_Module_Optima
             My.Computer.FileSystem.CurrentDirectory = JK_Rejestry.Rejestr_Odczytaj_Sciezka_Optima
 
             ' This replaces the instance created at module start, so each login uses a fresh
-            ' Application.
+            ' Application. The fallback partner of an earlier login is dropped with it.
             JK_OPT_Application = New CDNBase.Application
+            JK_OPT_Nieokreslony = Nothing
 
 
             If JK_Rejestry.Rejestr_Czy_jest("Serwer_HASP", False) Then
@@ -233,8 +235,8 @@ Public Module JK_Module_Optima
                    ByVal _Ulica As String) As Object
         '*******************************************************************************
         If IsNothing(JK_OPT_Nieokreslony) Then
-            ' The session and the lookup by code '!NIEOKREŚLONY!' run only on the first use. The
-            ' object stays in the module field for the rest of the process.
+            ' The session and the lookup by code '!NIEOKREŚLONY!' run only on the first use after
+            ' a login. The object stays in the module field until the next login or logout.
             Dim _JK_OPT_Sesja As Object = JK_OPT_Login.CreateSession
             JK_OPT_Nieokreslony = _JK_OPT_Sesja.CreateObject("CDN.Kontrahenci").Item("Knt_Kod='!NIEOKREŚLONY!'")
         End If
@@ -253,14 +255,18 @@ Public Module JK_Module_Optima
         kontrahent.Nazwa2 = Mid(_Nazwa.Trim, 51, 50)
         kontrahent.Nazwa3 = Mid(_Nazwa.Trim, 101, 50)
 
-        ' Only one address form is written. The fields of the other form keep whatever the cached
-        ' object already held.
+        ' Only one address form is written. The fields of the other form are cleared, so nothing
+        ' of an earlier call stays on the cached object.
         If _czy_Dodatkowe Then
             kontrahent.Adres.Dodatkowe = _Dodatkowe.Trim
+            kontrahent.Adres.Ulica = ""
+            kontrahent.Adres.KodPocztowyZKreska = ""
+            kontrahent.Adres.Miasto = ""
         Else
             kontrahent.Adres.Ulica = _Ulica.Trim
             kontrahent.Adres.KodPocztowyZKreska = _KodPocztowy.Trim
             kontrahent.Adres.Miasto = _Miasto.Trim
+            kontrahent.Adres.Dodatkowe = ""
         End If
 
 
