@@ -6,8 +6,6 @@ Imports JK_Bibliotekax_4
 Partial Public Class Form1
     Inherits JK_Bibliotekax_4.Form_Pusta
 
-    'Required by the Windows Form Designer
-
     Private Sub Button_WczytajArkusz_Click(sender As Object, e As EventArgs) Handles Button_WczytajArkusz.Click
 
         ' Save is enabled again only after a successful load.
@@ -37,10 +35,10 @@ Partial Public Class Form1
                     Podmiot += IIf(Podmiot.Trim <> "", ",", "") & "[" & element.ToString.Trim & "]"
                 Next
             Catch ex As Exception
-                Call JK_Komunikat(1, 20, "Błąd", "#CBłąd w zapisie konfiguracji pola: Podmiot; " & ex.Message, "", 1, "", 0, True, -1, DialogResult.OK, -1, "", 0, Nothing)
+                Call JK_Komunikat(_Tlo.Blada_Seria_Szary, _Ikona.Warning_Big, "Błąd", "#CBłąd w zapisie konfiguracji pola: Podmiot; " & ex.Message, "", _Button_Ikona.Ok, "", _Button_Ikona.Brak, True, -1, DialogResult.OK, -1, "", _Button_Ikona.Brak, Nothing)
             End Try
 
-            Dim komenda_inserta_Detal As String = ""
+            Dim zapytanie_SQL As String = ""
 
             Try
 
@@ -72,8 +70,6 @@ Partial Public Class Form1
                         order_by = data & IIf(Podmiot.Trim <> "", "," & Podmiot.Trim, "") & IIf(numer_pr_kor.Trim <> "", "," & numer_pr_kor.Trim, "")
                 End Select
 
-                order_by = order_by
-
                 'pozostałe kolumny
 
                 Dim select_pozostałych As String = ""
@@ -102,9 +98,9 @@ Partial Public Class Form1
 
                 ' In demo mode TOP 5 limits the read to five rows. The "$" suffix is added only to
                 ' the configured sheet name; a sheet picked from the combo is used as typed.
-                komenda_inserta_Detal = "SELECT " & IIf(_Czy_Wersja_Demo, " TOP  5 ", "") & " * " & IIf(select_pozostałych.Trim <> "", " , " & select_pozostałych, "") & " FROM [" & IIf(CheckBox_Excel.Checked, ComboBox_Arkusz.Text.Trim, IIf(ComboBox1.Text = "Sprzedaż", __Arkusz_przychodowy, __Arkusz_kosztowy) & "$") & "] "
+                zapytanie_SQL = "SELECT " & IIf(_Czy_Wersja_Demo, " TOP  5 ", "") & " * " & IIf(select_pozostałych.Trim <> "", " , " & select_pozostałych, "") & " FROM [" & IIf(CheckBox_Excel.Checked, ComboBox_Arkusz.Text.Trim, IIf(ComboBox1.Text = "Sprzedaż", __Arkusz_przychodowy, __Arkusz_kosztowy) & "$") & "] "
 
-                Dim myOleDbCommand As New OleDb.OleDbCommand(komenda_inserta_Detal, excelConnection)
+                Dim myOleDbCommand As New OleDb.OleDbCommand(zapytanie_SQL, excelConnection)
 
                 Dim adapter As New OleDb.OleDbDataAdapter(myOleDbCommand)
 
@@ -116,7 +112,7 @@ Partial Public Class Form1
                 ' disabled.
                 _DataTable = _DataTable.Select(" 1=1 ", IIf((Podmiot.Trim & IIf(Podmiot.Trim <> "", ",", "") & numer_pr_kor.Trim) <> "", order_by, "")).CopyToDataTable
 
-                Call JK_Bibliotekax_4.Module_Komunikat.JK_Komunikat(3, 17, "Informacja", "Wczytano rekordów: " & _DataTable.Rows.Count, "", 1, "", 0, False, -1, DialogResult.OK, -1, "", 0, Nothing)
+                Call JK_Bibliotekax_4.Module_Komunikat.JK_Komunikat(_Tlo.Zielony, _Ikona.Wykrzyknik, "Informacja", "Wczytano rekordów: " & _DataTable.Rows.Count, "", _Button_Ikona.Ok, "", _Button_Ikona.Brak, False, -1, DialogResult.OK, -1, "", _Button_Ikona.Brak, Nothing)
 
                 adapter.Dispose()
                 myOleDbCommand.Dispose()
@@ -128,12 +124,12 @@ Partial Public Class Form1
 
             Catch ex As Exception
                 excelConnection.Dispose()
-                Call JK_Komunikat(1, 20, "Błąd", "Zapytanie SQL:|" & komenda_inserta_Detal & "||" & ex.Message & "|||Prawdopodobnie błędnie określono parametry w konfiguracji!", "", 1, "", 0, True, -1, DialogResult.OK, -1, "", 0, Nothing)
+                Call JK_Komunikat(_Tlo.Blada_Seria_Szary, _Ikona.Warning_Big, "Błąd", "Zapytanie SQL:|" & zapytanie_SQL & "||" & ex.Message & "|||Prawdopodobnie błędnie określono parametry w konfiguracji!", "", _Button_Ikona.Ok, "", _Button_Ikona.Brak, True, -1, DialogResult.OK, -1, "", _Button_Ikona.Brak, Nothing)
             End Try
 
         Else
 
-            Call JK_Komunikat(1, 20, "Błąd", "|||Prawdopodobnie błędnie określono parametry w konfiguracji!", "", 1, "", 0, True, -1, DialogResult.OK, -1, "", 0, Nothing)
+            Call JK_Komunikat(_Tlo.Blada_Seria_Szary, _Ikona.Warning_Big, "Błąd", "|||Prawdopodobnie błędnie określono parametry w konfiguracji!", "", _Button_Ikona.Ok, "", _Button_Ikona.Brak, True, -1, DialogResult.OK, -1, "", _Button_Ikona.Brak, Nothing)
         End If
 
         ' The load button is disabled after every attempt, whether or not it succeeded.
@@ -176,7 +172,7 @@ Partial Public Class Form1
             Button_WczytajArkusz.Enabled = True
             Button_Zapisz.Enabled = False
         Catch ex As Exception
-            Call JK_Komunikat(1, 20, "Błąd", "Nie można otworzyć pliku:|" & OpenFileDialog1.FileName & "||" & ex.Message, "", 1, "", 0, True, -1, DialogResult.OK, -1, "", 0, Nothing)
+            Call JK_Komunikat(_Tlo.Blada_Seria_Szary, _Ikona.Warning_Big, "Błąd", "Nie można otworzyć pliku:|" & OpenFileDialog1.FileName & "||" & ex.Message, "", _Button_Ikona.Ok, "", _Button_Ikona.Brak, True, -1, DialogResult.OK, -1, "", _Button_Ikona.Brak, Nothing)
         End Try
 
     End Sub
