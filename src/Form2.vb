@@ -76,7 +76,7 @@ Public Class Form2
         If DGV.SelectedCells.Count > 0 Then
             '------------------------------------------------------------------
             'Usuwam poprzednie ustawienia dla bazy
-            Polecenie_txt = "delete from JK_ImportVAT3_KNF where JK_ImportVAT3_KNF_KNT = N'" & DGV.SelectedRows(0).Cells("DGV_Baza").Value.ToString.Trim.Replace("'", "''") & "'" & Chr(13) & Chr(10) & Chr(13) & Chr(10)
+            Polecenie_txt = "delete from JK_ImportVAT3_KNF where JK_ImportVAT3_KNF_KNT = N'" & DGV.SelectedRows(0).Cells("DGV_Baza").Value.ToString.Trim.Replace("'", "''") & "'" & vbCrLf & vbCrLf
             ' The delete runs before the inserts so that no parameter is stored twice for the
             ' base.
             Tabela_WykonajPolecenie(Polecenie_txt, True, 0)
@@ -85,7 +85,7 @@ Public Class Form2
             'Wpisuję nowe parametry dla bazy
             Dim Polecenie_Bez_wartosci As String = "insert into JK_ImportVAT3_KNF (JK_ImportVAT3_KNF_KNT, JK_ImportVAT3_KNF_Opis, JK_ImportVAT3_KNF_Sprzedaz, JK_ImportVAT3_KNF_Zakup, JK_ImportVAT3_KNF_String) values (N'" & DGV.SelectedRows(0).Cells("DGV_Baza").Value.ToString.Trim.Replace("'", "''") & "',N'"
             ' Closes the values list after the numeric String flag, which takes no quotes.
-            Dim Polecenie_Z_wartoscia As String = ")" & Chr(13) & Chr(10) & Chr(13) & Chr(10)
+            Dim Polecenie_Z_wartoscia As String = ")" & vbCrLf & vbCrLf
             For Each row As DataGridViewRow In DGV_Ustawienia.Rows
                 Polecenie_txt = Polecenie_Bez_wartosci & row.Cells("DGV_Ustawienia_Opis").Value.ToString.Replace("'", "''") & "',N'" & row.Cells("DGV_Ustawienia_Sprzedaz").Value.ToString.Replace("'", "''") & "',N'" & row.Cells("DGV_Ustawienia_Zakup").Value.ToString.Replace("'", "''") & "'," & IIf(CBool(row.Cells("DGV_Ustawienia_String").Value), 1, 0) & Polecenie_Z_wartoscia
                 Tabela_WykonajPolecenie(Polecenie_txt, True, 0)
@@ -106,10 +106,9 @@ Public Class Form2
     End Sub
 
     Private Sub DGV_CellClick(sender As Object, e As DataGridViewCellEventArgs) Handles DGV.CellClick
-        If e.RowIndex >= 0 And e.ColumnIndex = 0 Then
-            ' DGV is EditProgrammatically, so the check column changes only here; column 0 is
-            ' DGV_Check.
-            DGV.Rows(e.RowIndex).Cells.Item(0).Value = Not DGV.Rows(e.RowIndex).Cells.Item(0).Value
+        If e.RowIndex >= 0 And e.ColumnIndex = DGV_Check.Index Then
+            ' DGV is EditProgrammatically, so the check column changes only here.
+            DGV.Rows(e.RowIndex).Cells("DGV_Check").Value = Not DGV.Rows(e.RowIndex).Cells("DGV_Check").Value
             '-------------------------------------------------------
             'Zaznaczenie w DGV baz do importu
             Dim _Baza_wybrana As String = ""
@@ -131,13 +130,13 @@ Public Class Form2
     ''' </summary>
     Private Sub Button_CheckAll_Click(sender As Object, e As EventArgs) Handles Button_CheckAll.Click
         For Each row As DataGridViewRow In DGV.Rows
-            row.Cells(0).Value = True
+            row.Cells("DGV_Check").Value = True
         Next
     End Sub
 
     Private Sub Button_unCheckAll_Click(sender As Object, e As EventArgs) Handles Button_unCheckAll.Click
         For Each row As DataGridViewRow In DGV.Rows
-            row.Cells(0).Value = False
+            row.Cells("DGV_Check").Value = False
         Next
     End Sub
 
@@ -146,7 +145,7 @@ Public Class Form2
         If JK_Komunikat(_Tlo.Zolty, _Ikona.Wyciszenie, "Uwaga", "||Kopiowanie ustawień z konfiguracji skasuje Twoje ustawienia dla tego klienta!", "Kontynułuj", JK_Funkcje_Graficzne._Button_Ikona.Ptaszek, "Anuluj", JK_Funkcje_Graficzne._Button_Ikona.Przerwij, True, -1, System.Windows.Forms.DialogResult.OK, -1, "", JK_Funkcje_Graficzne._Button_Ikona.Brak, Nothing) = Module_Komunikat.JK_Komunikat_DialogResult_Enum.Ok Then
             '---------------------------------
 
-            Call knf()                      'Procedura kopiki tabela ustawień
+            Call Kopiuj_Z_Konfiguracji()    'Procedura kopiki tabela ustawień
         End If
     End Sub
 
@@ -154,18 +153,18 @@ Public Class Form2
     ''' Replaces the selected base's settings with the defaults from MyApp_Par_Dodatkowe; Sprzedaz
     ''' and Zakup both get the same registry value, and the String flag is always 0.
     ''' </summary>
-    Private Sub knf()
+    Private Sub Kopiuj_Z_Konfiguracji()
         If DGV.SelectedCells.Count > 0 Then
             '------------------------------------------------------------------
             'Usuwam poprzednie ustawienia dla bazy
-            Dim Polecenie_txt As String = "delete from JK_ImportVAT3_KNF where JK_ImportVAT3_KNF_KNT = N'" & DGV.SelectedRows(0).Cells("DGV_Baza").Value.ToString.Trim.Replace("'", "''") & "'" & Chr(13) & Chr(10) & Chr(13) & Chr(10)
+            Dim Polecenie_txt As String = "delete from JK_ImportVAT3_KNF where JK_ImportVAT3_KNF_KNT = N'" & DGV.SelectedRows(0).Cells("DGV_Baza").Value.ToString.Trim.Replace("'", "''") & "'" & vbCrLf & vbCrLf
             Tabela_WykonajPolecenie(Polecenie_txt, True, 0)
 
             '--------------------------------------------------------------
             'Wpisuję nowe parametry dla bazy
             Dim Polecenie_Bez_wartosci As String = "insert into JK_ImportVAT3_KNF (JK_ImportVAT3_KNF_KNT, JK_ImportVAT3_KNF_Opis, JK_ImportVAT3_KNF_Sprzedaz, JK_ImportVAT3_KNF_Zakup, JK_ImportVAT3_KNF_String) values (N'" & DGV.SelectedRows(0).Cells("DGV_Baza").Value.ToString.Trim.Replace("'", "''") & "',N'"
             ' The trailing 0 is the String flag for every inserted parameter.
-            Dim Polecenie_Z_wartoscia As String = ",0)" & Chr(13) & Chr(10) & Chr(13) & Chr(10)
+            Dim Polecenie_Z_wartoscia As String = ",0)" & vbCrLf & vbCrLf
             For Each Par_Dodatkowy In MyApp_Par_Dodatkowe.Par_Dodatkowe
                 Polecenie_txt = Polecenie_Bez_wartosci & Par_Dodatkowy.Opis.Replace("'", "''") & "',N'" & Rejestr_Odczytaj(Par_Dodatkowy.Opis, False).ToString.Replace("'", "''") & "',N'" & Rejestr_Odczytaj(Par_Dodatkowy.Opis, False).ToString.Replace("'", "''") & "'" & Polecenie_Z_wartoscia
                 Tabela_WykonajPolecenie(Polecenie_txt, True, 0)
@@ -201,7 +200,7 @@ Public Class Form2
                 ' A base with no stored settings is seeded from the defaults on first selection,
                 ' without asking.
                 If DGV_Ustawienia.Rows.Count = 0 Then
-                    knf()
+                    Kopiuj_Z_Konfiguracji()
 
                 End If
 
@@ -245,9 +244,8 @@ Public Class Form2
             Dim DTx As DataTable = Tabela_Select("*", "JK_ImportVAT3_KNF", "JK_ImportVAT3_KNF_KNT = N'" & DGV.SelectedRows(0).Cells("DGV_Baza").Value.ToString.Trim.Replace("'", "''") & "' and JK_ImportVAT3_KNF_Opis = N'" & Par_Dodatkowy.Opis.Replace("'", "''") & "' ", "", True, 0)
             If DTx.Rows.Count = 0 Then
                 Dim Polecenie_Bez_wartosci As String = "insert into JK_ImportVAT3_KNF (JK_ImportVAT3_KNF_KNT, JK_ImportVAT3_KNF_Opis, JK_ImportVAT3_KNF_Sprzedaz, JK_ImportVAT3_KNF_Zakup, JK_ImportVAT3_KNF_String) values (N'" & DGV.SelectedRows(0).Cells("DGV_Baza").Value.ToString.Trim.Replace("'", "''") & "',N'"
-                Dim Polecenie_Z_wartoscia As String = ",0)" & Chr(13) & Chr(10) & Chr(13) & Chr(10)
-                Dim Polecenie_txt As String = ""
-                Polecenie_txt = Polecenie_Bez_wartosci & Par_Dodatkowy.Opis.Replace("'", "''") & "',N'" & Rejestr_Odczytaj(Par_Dodatkowy.Opis, False).ToString.Replace("'", "''") & "',N'" & Rejestr_Odczytaj(Par_Dodatkowy.Opis, False).ToString.Replace("'", "''") & "'" & Polecenie_Z_wartoscia
+                Dim Polecenie_Z_wartoscia As String = ",0)" & vbCrLf & vbCrLf
+                Dim Polecenie_txt As String = Polecenie_Bez_wartosci & Par_Dodatkowy.Opis.Replace("'", "''") & "',N'" & Rejestr_Odczytaj(Par_Dodatkowy.Opis, False).ToString.Replace("'", "''") & "',N'" & Rejestr_Odczytaj(Par_Dodatkowy.Opis, False).ToString.Replace("'", "''") & "'" & Polecenie_Z_wartoscia
                 Tabela_WykonajPolecenie(Polecenie_txt, True, 0)
             End If
         Next
