@@ -12,7 +12,7 @@ Partial Public Class Form1
     ''' set for that rate, -3 and -4 read the net NP and ZW columns, -2 reads gross only, -1 reads
     ''' the generic columns and -99 builds a transport line. Any other value fills no amounts.
     ''' </summary>
-    Private Sub Dodaj_Element(ByVal stVAT As Integer, ByRef rVat As CDNRVAT.VATClass, ByVal pom_tab_TraNag_row As DataRow)
+    Private Sub Dodaj_Element(ByVal stVAT As Integer, ByRef rVat As CDNRVAT.VATClass, ByVal wiersz As DataRow)
         Try
             Dim RElementy As CDNRVAT.VATElement = rVat.Elementy.AddNew
             Dim KATEG_obj As CDNHeal.Kategoria
@@ -31,7 +31,7 @@ Partial Public Class Form1
                         ' one literal in the filter.
                         KATEG_obj = JK_Bibliotekax_4.JK_Module_Optima.JK_OPT_Sesja.createObject("CDN.Kategorie").Item("Kat_KodSzczegol='" & Mid(__Kategoria_Poz.Trim.ToUpper, 2) & "'")
                     Else
-                        KATEG_obj = JK_Bibliotekax_4.JK_Module_Optima.JK_OPT_Sesja.createObject("CDN.Kategorie").Item("Kat_KodSzczegol='" & (pom_tab_TraNag_row(__Kategoria_Poz) & "").Replace("'", "''") & "'")
+                        KATEG_obj = JK_Bibliotekax_4.JK_Module_Optima.JK_OPT_Sesja.createObject("CDN.Kategorie").Item("Kat_KodSzczegol='" & (wiersz(__Kategoria_Poz) & "").Replace("'", "''") & "'")
                     End If
                     RElementy.Kategoria = KATEG_obj
                 End If
@@ -44,7 +44,7 @@ Partial Public Class Form1
                         RElementy.KatOpis = Mid(__Kategoria_Poz_Opis.Trim, 2)
                     Else
                         ' Appending "" turns a DBNull cell into an empty string.
-                        RElementy.KatOpis = pom_tab_TraNag_row(__Kategoria_Poz_Opis) & ""
+                        RElementy.KatOpis = wiersz(__Kategoria_Poz_Opis) & ""
                     End If
                 End If
 
@@ -52,7 +52,7 @@ Partial Public Class Form1
                     If Mid(__Kategoria_Poz2.Trim.ToUpper, 1, 1) = "@" Then
                         KATEG2_obj = JK_Bibliotekax_4.JK_Module_Optima.JK_OPT_Sesja.createObject("CDN.Kategorie").Item("Kat_KodSzczegol='" & Mid(__Kategoria_Poz2.Trim.ToUpper, 2) & "'")
                     Else
-                        KATEG2_obj = JK_Bibliotekax_4.JK_Module_Optima.JK_OPT_Sesja.createObject("CDN.Kategorie").Item("Kat_KodSzczegol='" & (pom_tab_TraNag_row(__Kategoria_Poz2) & "").Replace("'", "''") & "'")
+                        KATEG2_obj = JK_Bibliotekax_4.JK_Module_Optima.JK_OPT_Sesja.createObject("CDN.Kategorie").Item("Kat_KodSzczegol='" & (wiersz(__Kategoria_Poz2) & "").Replace("'", "''") & "'")
                     End If
                     RElementy.Kategoria2 = KATEG2_obj
                 End If
@@ -62,7 +62,7 @@ Partial Public Class Form1
                     If Mid(__Kategoria_Poz2_Opis.Trim, 1, 1) = "@" Then
                         RElementy.Kat2Opis = Mid(__Kategoria_Poz2_Opis.Trim, 2)
                     Else
-                        RElementy.Kat2Opis = pom_tab_TraNag_row(__Kategoria_Poz2_Opis) & ""
+                        RElementy.Kat2Opis = wiersz(__Kategoria_Poz2_Opis) & ""
                     End If
                 End If
             End If
@@ -88,8 +88,8 @@ Partial Public Class Form1
                         RElementy.Stawka = CDbl(Mid(__STAWKA_VAT, 2).Replace("%", "").Trim.Replace(".", ","))
                     End If
                 Else
-                    If pom_tab_TraNag_row(__STAWKA_VAT).ToString.Trim.ToUpper = "NP" Or pom_tab_TraNag_row(__STAWKA_VAT).ToString.Trim.ToUpper = "ZW" Then
-                        If pom_tab_TraNag_row(__STAWKA_VAT).ToString.Trim.ToUpper = "NP" Then
+                    If wiersz(__STAWKA_VAT).ToString.Trim.ToUpper = "NP" Or wiersz(__STAWKA_VAT).ToString.Trim.ToUpper = "ZW" Then
+                        If wiersz(__STAWKA_VAT).ToString.Trim.ToUpper = "NP" Then
                             RElementy.Stawka = 0
                             RElementy.Flaga = 4
                         Else
@@ -102,17 +102,17 @@ Partial Public Class Form1
                             ' 23. Every value below 1 is scaled this way, so "0.5" becomes 50.
                             ' Text such as "23%" cannot be compared with 1 and falls into the
                             ' Catch.
-                            If (pom_tab_TraNag_row(__STAWKA_VAT) & "").Replace(".", ",") < 1 Then
-                                RElementy.Stawka = (pom_tab_TraNag_row(__STAWKA_VAT) & "").Replace(".", ",") * 100
+                            If (wiersz(__STAWKA_VAT) & "").Replace(".", ",") < 1 Then
+                                RElementy.Stawka = (wiersz(__STAWKA_VAT) & "").Replace(".", ",") * 100
                             Else
-                                RElementy.Stawka = (pom_tab_TraNag_row(__STAWKA_VAT) & "").ToString.Replace("%", "").Replace(".", ",")
+                                RElementy.Stawka = (wiersz(__STAWKA_VAT) & "").Replace("%", "").Replace(".", ",")
                             End If
 
                         Catch ex As Exception
                             ' "%" is stripped and the text is assigned as it stands. If it still
                             ' does not convert, the exception reaches the outer Catch and the rest
                             ' of the element is left unfilled.
-                            RElementy.Stawka = (pom_tab_TraNag_row(__STAWKA_VAT) & "").ToString.Replace("%", "").Replace(".", ",")
+                            RElementy.Stawka = (wiersz(__STAWKA_VAT) & "").Replace("%", "").Replace(".", ",")
                         End Try
                     End If
                 End If
@@ -140,34 +140,34 @@ Partial Public Class Form1
                         ' Flag 4 here comes from an NP rate parsed above. The rate (the fixed "@"
                         ' value or the rate column) is read again to pick the NP or ZW column set.
                         If RElementy.Flaga = 4 Then
-                            If If(Mid(__STAWKA_VAT.Trim, 1, 1) = "@", Mid(__STAWKA_VAT, 2), pom_tab_TraNag_row(__STAWKA_VAT).ToString).Trim.ToUpper = "NP" Then
+                            If If(Mid(__STAWKA_VAT.Trim, 1, 1) = "@", Mid(__STAWKA_VAT, 2), wiersz(__STAWKA_VAT).ToString).Trim.ToUpper = "NP" Then
                                 If __NETTOWal_NP.Trim.ToUpper <> "BRAK" Then
-                                    RElementy.Netto = (pom_tab_TraNag_row(__NETTOWal_NP) & "").ToString.Replace(".", ",")
+                                    RElementy.Netto = (wiersz(__NETTOWal_NP) & "").Replace(".", ",")
                                 End If
                                 If __Waluta.Trim.ToUpper <> "BRAK" Then
                                     ' System amounts are filled only for a currency other than
                                     ' PLN. The text is compared as stored, with no trimming or
                                     ' case change.
-                                    If (pom_tab_TraNag_row(__Waluta) & "") <> "PLN" Then
+                                    If (wiersz(__Waluta) & "") <> "PLN" Then
                                         If __NettoSys_NP.Trim.ToUpper <> "BRAK" Then
-                                            RElementy.NettoSys = (pom_tab_TraNag_row(__NettoSys_NP) & "").ToString.Replace(".", ",")
+                                            RElementy.NettoSys = (wiersz(__NettoSys_NP) & "").Replace(".", ",")
                                         End If
                                         If __NettoSysDoVAT_NP.Trim.ToUpper <> "BRAK" Then
-                                            RElementy.NettoSysDoVAT = (pom_tab_TraNag_row(__NettoSysDoVAT_NP) & "").ToString.Replace(".", ",")
+                                            RElementy.NettoSysDoVAT = (wiersz(__NettoSysDoVAT_NP) & "").Replace(".", ",")
                                         End If
                                     End If
                                 End If
                             Else
                                 If __NETTOWal_ZW.Trim.ToUpper <> "BRAK" Then
-                                    RElementy.Netto = pom_tab_TraNag_row(__NETTOWal_ZW) & ""
+                                    RElementy.Netto = wiersz(__NETTOWal_ZW) & ""
                                 End If
                                 If __Waluta.Trim.ToUpper <> "BRAK" Then
-                                    If (pom_tab_TraNag_row(__Waluta) & "") <> "PLN" Then
+                                    If (wiersz(__Waluta) & "") <> "PLN" Then
                                         If __NettoSys_ZW.Trim.ToUpper <> "BRAK" Then
-                                            RElementy.NettoSys = (pom_tab_TraNag_row(__NettoSys_ZW) & "").ToString.Replace(".", ",")
+                                            RElementy.NettoSys = (wiersz(__NettoSys_ZW) & "").Replace(".", ",")
                                         End If
                                         If __NettoSysDoVAT_ZW.Trim.ToUpper <> "BRAK" Then
-                                            RElementy.NettoSysDoVAT = (pom_tab_TraNag_row(__NettoSysDoVAT_ZW) & "").ToString.Replace(".", ",")
+                                            RElementy.NettoSysDoVAT = (wiersz(__NettoSysDoVAT_ZW) & "").Replace(".", ",")
                                         End If
                                     End If
                                 End If
@@ -176,15 +176,15 @@ Partial Public Class Form1
                             Exit Do
                         Else
                             If __NETTOWal_0.Trim.ToUpper <> "BRAK" Then
-                                RElementy.Netto = (pom_tab_TraNag_row(__NETTOWal_0) & "").ToString.Replace(".", ",")
+                                RElementy.Netto = (wiersz(__NETTOWal_0) & "").Replace(".", ",")
                             End If
                             If __Waluta.Trim.ToUpper <> "BRAK" Then
-                                If (pom_tab_TraNag_row(__Waluta) & "") <> "PLN" Then
+                                If (wiersz(__Waluta) & "") <> "PLN" Then
                                     If __NettoSys_0.Trim.ToUpper <> "BRAK" Then
-                                        RElementy.NettoSys = (pom_tab_TraNag_row(__NettoSys_0) & "").ToString.Replace(".", ",")
+                                        RElementy.NettoSys = (wiersz(__NettoSys_0) & "").Replace(".", ",")
                                     End If
                                     If __NettoSysDoVAT_0.Trim.ToUpper <> "BRAK" Then
-                                        RElementy.NettoSysDoVAT = (pom_tab_TraNag_row(__NettoSysDoVAT_0) & "").ToString.Replace(".", ",")
+                                        RElementy.NettoSysDoVAT = (wiersz(__NettoSysDoVAT_0) & "").Replace(".", ",")
                                     End If
                                 End If
                             End If
@@ -199,7 +199,7 @@ Partial Public Class Form1
                         If Mid(__Kategoria_Poz_Transport.Trim.ToUpper, 1, 1) = "@" Then
                             KATEG_obj = JK_Bibliotekax_4.JK_Module_Optima.JK_OPT_Sesja.createObject("CDN.Kategorie").Item("Kat_KodSzczegol='" & Mid(__Kategoria_Poz_Transport.Trim.ToUpper, 2) & "'")
                         Else
-                            KATEG_obj = JK_Bibliotekax_4.JK_Module_Optima.JK_OPT_Sesja.createObject("CDN.Kategorie").Item("Kat_KodSzczegol='" & (pom_tab_TraNag_row(__Kategoria_Poz_Transport) & "").Replace("'", "''") & "'")
+                            KATEG_obj = JK_Bibliotekax_4.JK_Module_Optima.JK_OPT_Sesja.createObject("CDN.Kategorie").Item("Kat_KodSzczegol='" & (wiersz(__Kategoria_Poz_Transport) & "").Replace("'", "''") & "'")
                         End If
                         RElementy.Kategoria = KATEG_obj
                     End If
@@ -209,7 +209,7 @@ Partial Public Class Form1
                         If Mid(__Kategoria_Poz_Opis_Transport.Trim, 1, 1) = "@" Then
                             RElementy.KatOpis = Mid(__Kategoria_Poz_Opis_Transport.Trim, 2)
                         Else
-                            RElementy.KatOpis = pom_tab_TraNag_row(__Kategoria_Poz_Opis_Transport) & ""
+                            RElementy.KatOpis = wiersz(__Kategoria_Poz_Opis_Transport) & ""
                         End If
                     End If
 
@@ -217,7 +217,7 @@ Partial Public Class Form1
                         If Mid(__Kategoria_Poz2_Transport.Trim.ToUpper, 1, 1) = "@" Then
                             KATEG2_obj = JK_Bibliotekax_4.JK_Module_Optima.JK_OPT_Sesja.createObject("CDN.Kategorie").Item("Kat_KodSzczegol='" & Mid(__Kategoria_Poz2_Transport.Trim.ToUpper, 2) & "'")
                         Else
-                            KATEG2_obj = JK_Bibliotekax_4.JK_Module_Optima.JK_OPT_Sesja.createObject("CDN.Kategorie").Item("Kat_KodSzczegol='" & (pom_tab_TraNag_row(__Kategoria_Poz2_Transport) & "").Replace("'", "''") & "'")
+                            KATEG2_obj = JK_Bibliotekax_4.JK_Module_Optima.JK_OPT_Sesja.createObject("CDN.Kategorie").Item("Kat_KodSzczegol='" & (wiersz(__Kategoria_Poz2_Transport) & "").Replace("'", "''") & "'")
                         End If
                         RElementy.Kategoria2 = KATEG2_obj
                     End If
@@ -227,7 +227,7 @@ Partial Public Class Form1
                         If Mid(__Kategoria_Poz2_Opis_Transport.Trim, 1, 1) = "@" Then
                             RElementy.Kat2Opis = Mid(__Kategoria_Poz2_Opis_Transport.Trim, 2)
                         Else
-                            RElementy.Kat2Opis = pom_tab_TraNag_row(__Kategoria_Poz2_Opis_Transport) & ""
+                            RElementy.Kat2Opis = wiersz(__Kategoria_Poz2_Opis_Transport) & ""
                         End If
                     End If
 
@@ -246,8 +246,8 @@ Partial Public Class Form1
                                 RElementy.Stawka = CDbl(Mid(__STAWKA_VAT_Transport, 2).Replace("%", "").Trim.Replace(".", ","))
                             End If
                         Else
-                            If pom_tab_TraNag_row(__STAWKA_VAT_Transport).ToString.Trim.ToUpper = "NP" Or pom_tab_TraNag_row(__STAWKA_VAT_Transport).ToString.Trim.ToUpper = "ZW" Then
-                                If pom_tab_TraNag_row(__STAWKA_VAT_Transport).ToString.Trim.ToUpper = "NP" Then
+                            If wiersz(__STAWKA_VAT_Transport).ToString.Trim.ToUpper = "NP" Or wiersz(__STAWKA_VAT_Transport).ToString.Trim.ToUpper = "ZW" Then
+                                If wiersz(__STAWKA_VAT_Transport).ToString.Trim.ToUpper = "NP" Then
                                     RElementy.Stawka = 0
                                     RElementy.Flaga = 4
                                 Else
@@ -256,13 +256,13 @@ Partial Public Class Form1
                                 End If
                             Else
                                 Try
-                                    If (pom_tab_TraNag_row(__STAWKA_VAT_Transport) & "").Replace(".", ",") < 1 Then
-                                        RElementy.Stawka = (pom_tab_TraNag_row(__STAWKA_VAT_Transport) & "").ToString.Replace(".", ",") * 100
+                                    If (wiersz(__STAWKA_VAT_Transport) & "").Replace(".", ",") < 1 Then
+                                        RElementy.Stawka = (wiersz(__STAWKA_VAT_Transport) & "").Replace(".", ",") * 100
                                     Else
-                                        RElementy.Stawka = (pom_tab_TraNag_row(__STAWKA_VAT_Transport) & "").ToString.Replace("%", "").ToString.Replace(".", ",")
+                                        RElementy.Stawka = (wiersz(__STAWKA_VAT_Transport) & "").Replace("%", "").Replace(".", ",")
                                     End If
                                 Catch ex As Exception
-                                    RElementy.Stawka = (pom_tab_TraNag_row(__STAWKA_VAT_Transport) & "").ToString.Replace("%", "").ToString.Replace(".", ",")
+                                    RElementy.Stawka = (wiersz(__STAWKA_VAT_Transport) & "").Replace("%", "").Replace(".", ",")
                                 End Try
                             End If
                         End If
@@ -271,10 +271,10 @@ Partial Public Class Form1
                     ' here because Exit Sub skips that mapping.
                     RElementy.RodzajZakupu = 4
                     If __NETTOWal_Transport.Trim.ToUpper <> "BRAK" Then
-                        RElementy.Netto = (pom_tab_TraNag_row(__NETTOWal_Transport) & "").ToString.Replace(".", ",")
+                        RElementy.Netto = (wiersz(__NETTOWal_Transport) & "").Replace(".", ",")
                     End If
                     If __VATWal_Transport.Trim.ToUpper <> "BRAK" Then
-                        RElementy.VAT = (pom_tab_TraNag_row(__VATWal_Transport) & "").ToString.Replace(".", ",")
+                        RElementy.VAT = (wiersz(__VATWal_Transport) & "").Replace(".", ",")
                     End If
                     ' Leaving here skips the status, deduction and purchase-type steps below. A
                     ' transport line therefore keeps purchase type 4 and its rate flag, whatever
@@ -282,70 +282,70 @@ Partial Public Class Form1
                     Exit Sub
                 Case 5 ' VAT 5 !!!
                     If __NETTOWal_5.Trim.ToUpper <> "BRAK" Then
-                        RElementy.Netto = (pom_tab_TraNag_row(__NETTOWal_5) & "").ToString.Replace(".", ",")
+                        RElementy.Netto = (wiersz(__NETTOWal_5) & "").Replace(".", ",")
                     End If
                     If __VATWal_5.Trim.ToUpper <> "BRAK" Then
-                        RElementy.VAT = (pom_tab_TraNag_row(__VATWal_5) & "").ToString.Replace(".", ",")
+                        RElementy.VAT = (wiersz(__VATWal_5) & "").Replace(".", ",")
                     End If
                     If __Waluta.Trim.ToUpper <> "BRAK" Then
-                        If (pom_tab_TraNag_row(__Waluta) & "") <> "PLN" Then
+                        If (wiersz(__Waluta) & "") <> "PLN" Then
                             If __NettoSys_5.Trim.ToUpper <> "BRAK" Then
-                                RElementy.NettoSys = (pom_tab_TraNag_row(__NettoSys_5) & "").ToString.Replace(".", ",")
+                                RElementy.NettoSys = (wiersz(__NettoSys_5) & "").Replace(".", ",")
                             End If
                             If __NettoSysDoVAT_5.Trim.ToUpper <> "BRAK" Then
-                                RElementy.NettoSysDoVAT = (pom_tab_TraNag_row(__NettoSysDoVAT_5) & "").ToString.Replace(".", ",")
+                                RElementy.NettoSysDoVAT = (wiersz(__NettoSysDoVAT_5) & "").Replace(".", ",")
                             End If
                             If __VATSys_5.Trim.ToUpper <> "BRAK" Then
-                                RElementy.VATSys = (pom_tab_TraNag_row(__VATSys_5) & "").ToString.Replace(".", ",")
+                                RElementy.VATSys = (wiersz(__VATSys_5) & "").Replace(".", ",")
                             End If
                             If __VATSysDoVAT_5.Trim.ToUpper <> "BRAK" Then
-                                RElementy.VATSysDoVAT = (pom_tab_TraNag_row(__VATSysDoVAT_5) & "").ToString.Replace(".", ",")
+                                RElementy.VATSysDoVAT = (wiersz(__VATSysDoVAT_5) & "").Replace(".", ",")
                             End If
                         End If
                     End If
                 Case 8 ' VAT 8 !!!
                     If __NETTOWal_8.Trim.ToUpper <> "BRAK" Then
-                        RElementy.Netto = (pom_tab_TraNag_row(__NETTOWal_8) & "").ToString.Replace(".", ",")
+                        RElementy.Netto = (wiersz(__NETTOWal_8) & "").Replace(".", ",")
                     End If
                     If __VATWal_8.Trim.ToUpper <> "BRAK" Then
-                        RElementy.VAT = (pom_tab_TraNag_row(__VATWal_8) & "").ToString.Replace(".", ",")
+                        RElementy.VAT = (wiersz(__VATWal_8) & "").Replace(".", ",")
                     End If
                     If __Waluta.Trim.ToUpper <> "BRAK" Then
-                        If (pom_tab_TraNag_row(__Waluta) & "") <> "PLN" Then
+                        If (wiersz(__Waluta) & "") <> "PLN" Then
                             If __NettoSys_8.Trim.ToUpper <> "BRAK" Then
-                                RElementy.NettoSys = (pom_tab_TraNag_row(__NettoSys_8) & "").ToString.Replace(".", ",")
+                                RElementy.NettoSys = (wiersz(__NettoSys_8) & "").Replace(".", ",")
                             End If
                             If __NettoSysDoVAT_8.Trim.ToUpper <> "BRAK" Then
-                                RElementy.NettoSysDoVAT = (pom_tab_TraNag_row(__NettoSysDoVAT_8) & "").ToString.Replace(".", ",")
+                                RElementy.NettoSysDoVAT = (wiersz(__NettoSysDoVAT_8) & "").Replace(".", ",")
                             End If
                             If __VATSys_8.Trim.ToUpper <> "BRAK" Then
-                                RElementy.VATSys = (pom_tab_TraNag_row(__VATSys_8) & "").ToString.Replace(".", ",")
+                                RElementy.VATSys = (wiersz(__VATSys_8) & "").Replace(".", ",")
                             End If
                             If __VATSysDoVAT_8.Trim.ToUpper <> "BRAK" Then
-                                RElementy.VATSysDoVAT = (pom_tab_TraNag_row(__VATSysDoVAT_8) & "").ToString.Replace(".", ",")
+                                RElementy.VATSysDoVAT = (wiersz(__VATSysDoVAT_8) & "").Replace(".", ",")
                             End If
                         End If
                     End If
                 Case 23 ' VAT 23 !!!
                     If __NETTOWal_23.Trim.ToUpper <> "BRAK" Then
-                        RElementy.Netto = (pom_tab_TraNag_row(__NETTOWal_23) & "").ToString.Replace(".", ",")
+                        RElementy.Netto = (wiersz(__NETTOWal_23) & "").Replace(".", ",")
                     End If
                     If __VATWal_23.Trim.ToUpper <> "BRAK" Then
-                        RElementy.VAT = (pom_tab_TraNag_row(__VATWal_23) & "").ToString.Replace(".", ",")
+                        RElementy.VAT = (wiersz(__VATWal_23) & "").Replace(".", ",")
                     End If
                     If __Waluta.Trim.ToUpper <> "BRAK" Then
-                        If (pom_tab_TraNag_row(__Waluta) & "") <> "PLN" Then
+                        If (wiersz(__Waluta) & "") <> "PLN" Then
                             If __NettoSys_23.Trim.ToUpper <> "BRAK" Then
-                                RElementy.NettoSys = (pom_tab_TraNag_row(__NettoSys_23) & "").ToString.Replace(".", ",")
+                                RElementy.NettoSys = (wiersz(__NettoSys_23) & "").Replace(".", ",")
                             End If
                             If __NettoSysDoVAT_23.Trim.ToUpper <> "BRAK" Then
-                                RElementy.NettoSysDoVAT = (pom_tab_TraNag_row(__NettoSysDoVAT_23) & "").ToString.Replace(".", ",")
+                                RElementy.NettoSysDoVAT = (wiersz(__NettoSysDoVAT_23) & "").Replace(".", ",")
                             End If
                             If __VATSys_23.Trim.ToUpper <> "BRAK" Then
-                                RElementy.VATSys = (pom_tab_TraNag_row(__VATSys_23) & "").ToString.Replace(".", ",")
+                                RElementy.VATSys = (wiersz(__VATSys_23) & "").Replace(".", ",")
                             End If
                             If __VATSysDoVAT_23.Trim.ToUpper <> "BRAK" Then
-                                RElementy.VATSysDoVAT = (pom_tab_TraNag_row(__VATSysDoVAT_23) & "").ToString.Replace(".", ",")
+                                RElementy.VATSysDoVAT = (wiersz(__VATSysDoVAT_23) & "").Replace(".", ",")
                             End If
                         End If
                     End If
@@ -355,15 +355,15 @@ Partial Public Class Form1
                     RElementy.Flaga = 4
                     RElementy.Stawka = 0
                     If __NETTOWal_NP.Trim.ToUpper <> "BRAK" Then
-                        RElementy.Netto = (pom_tab_TraNag_row(__NETTOWal_NP) & "").ToString.Replace(".", ",")
+                        RElementy.Netto = (wiersz(__NETTOWal_NP) & "").Replace(".", ",")
                     End If
                     If __Waluta.Trim.ToUpper <> "BRAK" Then
-                        If (pom_tab_TraNag_row(__Waluta) & "") <> "PLN" Then
+                        If (wiersz(__Waluta) & "") <> "PLN" Then
                             If __NettoSys_NP.Trim.ToUpper <> "BRAK" Then
-                                RElementy.NettoSys = (pom_tab_TraNag_row(__NettoSys_NP) & "").ToString.Replace(".", ",")
+                                RElementy.NettoSys = (wiersz(__NettoSys_NP) & "").Replace(".", ",")
                             End If
                             If __NettoSysDoVAT_NP.Trim.ToUpper <> "BRAK" Then
-                                RElementy.NettoSysDoVAT = (pom_tab_TraNag_row(__NettoSysDoVAT_NP) & "").ToString.Replace(".", ",")
+                                RElementy.NettoSysDoVAT = (wiersz(__NettoSysDoVAT_NP) & "").Replace(".", ",")
                             End If
                         End If
                     End If
@@ -371,21 +371,21 @@ Partial Public Class Form1
                     RElementy.Flaga = 1
                     RElementy.Stawka = 0
                     If __NETTOWal_ZW.Trim.ToUpper <> "BRAK" Then
-                        RElementy.Netto = (pom_tab_TraNag_row(__NETTOWal_ZW) & "").ToString.Replace(".", ",")
+                        RElementy.Netto = (wiersz(__NETTOWal_ZW) & "").Replace(".", ",")
                     End If
                     If __Waluta.Trim.ToUpper <> "BRAK" Then
-                        If (pom_tab_TraNag_row(__Waluta) & "") <> "PLN" Then
+                        If (wiersz(__Waluta) & "") <> "PLN" Then
                             If __NettoSys_ZW.Trim.ToUpper <> "BRAK" Then
-                                RElementy.NettoSys = (pom_tab_TraNag_row(__NettoSys_ZW) & "").ToString.Replace(".", ",")
+                                RElementy.NettoSys = (wiersz(__NettoSys_ZW) & "").Replace(".", ",")
                             End If
                             If __NettoSysDoVAT_ZW.Trim.ToUpper <> "BRAK" Then
-                                RElementy.NettoSysDoVAT = (pom_tab_TraNag_row(__NettoSysDoVAT_ZW) & "").ToString.Replace(".", ",")
+                                RElementy.NettoSysDoVAT = (wiersz(__NettoSysDoVAT_ZW) & "").Replace(".", ",")
                             End If
                         End If
                     End If
                 Case -2 ' BRUTTO
                     If __BRUTTOWal.Trim.ToUpper <> "BRAK" Then
-                        RElementy.Brutto = (pom_tab_TraNag_row(__BRUTTOWal) & "").ToString.Replace(".", ",")
+                        RElementy.Brutto = (wiersz(__BRUTTOWal) & "").Replace(".", ",")
                     End If
                     If __Waluta.Trim.ToUpper <> "BRAK" Then
                         ' A "@" first character means the currency is a fixed value rather than a
@@ -394,44 +394,44 @@ Partial Public Class Form1
                         ' is trimmed.
                         If Mid(__Waluta, 1, 1).Trim = "@" Then
                             If __BRUTTOSys.Trim.ToUpper <> "BRAK" Then
-                                RElementy.BruttoSys = (pom_tab_TraNag_row(__BRUTTOSys) & "").ToString.Replace(".", ",")
+                                RElementy.BruttoSys = (wiersz(__BRUTTOSys) & "").Replace(".", ",")
                             End If
                             If __BRUTTOSysDoVAT.Trim.ToUpper <> "BRAK" Then
-                                RElementy.BruttoSysDoVAT = (pom_tab_TraNag_row(__BRUTTOSysDoVAT) & "").ToString.Replace(".", ",")
+                                RElementy.BruttoSysDoVAT = (wiersz(__BRUTTOSysDoVAT) & "").Replace(".", ",")
                             End If
                         Else
-                            If (pom_tab_TraNag_row(__Waluta) & "") <> "PLN" Then
+                            If (wiersz(__Waluta) & "") <> "PLN" Then
                                 If __BRUTTOSys.Trim.ToUpper <> "BRAK" Then
-                                    RElementy.BruttoSys = (pom_tab_TraNag_row(__BRUTTOSys) & "").ToString.Replace(".", ",")
+                                    RElementy.BruttoSys = (wiersz(__BRUTTOSys) & "").Replace(".", ",")
                                 End If
                                 If __BRUTTOSysDoVAT.Trim.ToUpper <> "BRAK" Then
-                                    RElementy.BruttoSysDoVAT = (pom_tab_TraNag_row(__BRUTTOSysDoVAT) & "").ToString.Replace(".", ",")
+                                    RElementy.BruttoSysDoVAT = (wiersz(__BRUTTOSysDoVAT) & "").Replace(".", ",")
                                 End If
                             End If
                         End If
                     End If
                 Case -1
                     If __NETTOWal.Trim.ToUpper <> "BRAK" Then
-                        RElementy.Netto = (pom_tab_TraNag_row(__NETTOWal) & "").ToString.Replace(".", ",")
+                        RElementy.Netto = (wiersz(__NETTOWal) & "").Replace(".", ",")
                     End If
                     If __VATWal.Trim.ToUpper <> "BRAK" Then
-                        RElementy.VAT = (pom_tab_TraNag_row(__VATWal) & "").ToString.Replace(".", ",")
+                        RElementy.VAT = (wiersz(__VATWal) & "").Replace(".", ",")
                     End If
                     If __Waluta.Trim.ToUpper <> "BRAK" Then
                         ' Here the currency is trimmed and uppercased before the compare, so " pln
                         ' " counts as PLN. The other branches compare the text as stored.
-                        If (pom_tab_TraNag_row(__Waluta) & "").ToString.Trim.ToUpper <> "PLN" Then
+                        If (wiersz(__Waluta) & "").Trim.ToUpper <> "PLN" Then
                             If __NettoSys.Trim.ToUpper <> "BRAK" Then
-                                RElementy.NettoSys = (pom_tab_TraNag_row(__NettoSys) & "").ToString.Replace(".", ",")
+                                RElementy.NettoSys = (wiersz(__NettoSys) & "").Replace(".", ",")
                             End If
                             If __NettoSysDoVAT.Trim.ToUpper <> "BRAK" Then
-                                RElementy.NettoSysDoVAT = (pom_tab_TraNag_row(__NettoSysDoVAT) & "").ToString.Replace(".", ",")
+                                RElementy.NettoSysDoVAT = (wiersz(__NettoSysDoVAT) & "").Replace(".", ",")
                             End If
                             If __VATSys.Trim.ToUpper <> "BRAK" Then
-                                RElementy.VATSys = (pom_tab_TraNag_row(__VATSys) & "").ToString.Replace(".", ",")
+                                RElementy.VATSys = (wiersz(__VATSys) & "").Replace(".", ",")
                             End If
                             If __VATSysDoVAT.Trim.ToUpper <> "BRAK" Then
-                                RElementy.VATSysDoVAT = (pom_tab_TraNag_row(__VATSysDoVAT) & "").ToString.Replace(".", ",")
+                                RElementy.VATSysDoVAT = (wiersz(__VATSysDoVAT) & "").Replace(".", ",")
                             End If
                         End If
                     End If
@@ -441,7 +441,7 @@ Partial Public Class Form1
 
             ' STATUS
             If __Status_VAT.Trim.ToUpper <> "BRAK" Then
-                Select Case pom_tab_TraNag_row(__Status_VAT).ToString.ToUpper
+                Select Case wiersz(__Status_VAT).ToString.ToUpper
                     Case "ZWOLNIONA"
                         RElementy.Flaga = 1
                     Case "OPODATKOWANA"
@@ -454,7 +454,7 @@ Partial Public Class Form1
             ' Odliczenia proporcja
             If ComboBox1.Text = "Sprzedaż" Then
                 If __UWZ_W_PROPORCJI.Trim.ToUpper <> "BRAK" Then
-                    Select Case pom_tab_TraNag_row(__UWZ_W_PROPORCJI).ToString.ToUpper
+                    Select Case wiersz(__UWZ_W_PROPORCJI).ToString.ToUpper
                         Case "UWZGLĘDNIAJ"
                             RElementy.Odliczenia = 1
                         Case "NIE UWZGLĘDNIAJ"
@@ -465,7 +465,7 @@ Partial Public Class Form1
                 End If
             Else
                 If __ODLICZENIA_VAT.Trim.ToUpper <> "BRAK" Then
-                    Select Case pom_tab_TraNag_row(__ODLICZENIA_VAT).ToString.ToUpper
+                    Select Case wiersz(__ODLICZENIA_VAT).ToString.ToUpper
                         Case "TAK"
                             RElementy.Odliczenia = 1
                         Case "NIE"
@@ -477,7 +477,7 @@ Partial Public Class Form1
 
                 ' zakup
                 If __Rodzaj_zakupu.Trim.ToUpper <> "BRAK" Then
-                    Dim pom_zakup As String = pom_tab_TraNag_row(__Rodzaj_zakupu).ToString.ToUpper
+                    Dim pom_zakup As String = wiersz(__Rodzaj_zakupu).ToString.ToUpper
                     ' Pairs are applied in order to the whole text, so a later pair sees the
                     ' result of an earlier one, and pairs with an empty side are skipped.
                     ' Replacement is by substring: ("TOW", "TOWARY") turns "TOW" into "TOWARY" but

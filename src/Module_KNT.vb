@@ -272,13 +272,13 @@ Module Module_KNT
     ''' on any error while creating, it returns the !NIEOKREŚLONY! contractor filled with the
     ''' row's data.
     ''' </summary>
-    Public Function Dodaj_KNT(ByVal pom_tab_TraNag_row As DataRow) As Kontrahent
+    Public Function Dodaj_KNT(ByVal wiersz As DataRow) As Kontrahent
         Dim rKontrahent As Kontrahent = New KontrahentClass
         rKontrahent = Nothing
 
         ' Spaces and dashes are removed and letters uppercased, so "de 123-456" becomes
         ' "DE123456". A DBNull cell gives "".
-        Dim rNIP As String = (pom_tab_TraNag_row(__Nip) & "").ToString.Replace(" ", "").Replace("-", "").Trim.ToUpper
+        Dim rNIP As String = (wiersz(__Nip) & "").Replace(" ", "").Replace("-", "").Trim.ToUpper
 
         If Form1.CheckBox_Zakladac_KNT.Checked Then
             Try
@@ -296,7 +296,7 @@ Module Module_KNT
                     If Mid(__Nip_ISO, 1, 1) = "@" Then
                         __Nip_ISO_Pom = Mid(__Nip_ISO, 2)
                     Else
-                        __Nip_ISO_Pom = (pom_tab_TraNag_row(__Nip_ISO) & "").ToString.Trim.ToUpper
+                        __Nip_ISO_Pom = (wiersz(__Nip_ISO) & "").Trim.ToUpper
                     End If
                     ' "PL" is treated as domestic and cleared, so the number is validated
                     ' without a prefix.
@@ -352,14 +352,14 @@ Module Module_KNT
                 rKontrahent.Nazwa3 = Mid(__Podmiot_Nazwa_Wartosc, 101, 50)
                 ' For each address field, "BRAK" in the configuration means there is no
                 ' column. Any other value is the name of the column read from the row.
-                If __Podmiot_Ulica.Trim.ToUpper <> "BRAK" Then rKontrahent.Adres.Ulica = CType(pom_tab_TraNag_row(__Podmiot_Ulica) & "", String)
-                If __Podmiot_Kod_Pocztowy.Trim.ToUpper <> "BRAK" Then rKontrahent.Adres.KodPocztowyZKreska = CType(pom_tab_TraNag_row(__Podmiot_Kod_Pocztowy) & "", String)
+                If __Podmiot_Ulica.Trim.ToUpper <> "BRAK" Then rKontrahent.Adres.Ulica = wiersz(__Podmiot_Ulica) & ""
+                If __Podmiot_Kod_Pocztowy.Trim.ToUpper <> "BRAK" Then rKontrahent.Adres.KodPocztowyZKreska = wiersz(__Podmiot_Kod_Pocztowy) & ""
                 If __Podmiot_Miasto.Trim.ToUpper <> "BRAK" Then
-                    rKontrahent.Adres.Miasto = CType(pom_tab_TraNag_row(__Podmiot_Miasto) & "", String)
+                    rKontrahent.Adres.Miasto = wiersz(__Podmiot_Miasto) & ""
                     ' The city column fills both Miasto and Poczta.
-                    rKontrahent.Adres.Poczta = CType(pom_tab_TraNag_row(__Podmiot_Miasto) & "", String)
+                    rKontrahent.Adres.Poczta = wiersz(__Podmiot_Miasto) & ""
                 End If
-                If __Podmiot_Kraj.Trim.ToUpper <> "BRAK" Then rKontrahent.Adres.Kraj = CType(pom_tab_TraNag_row(__Podmiot_Kraj) & "", String)
+                If __Podmiot_Kraj.Trim.ToUpper <> "BRAK" Then rKontrahent.Adres.Kraj = wiersz(__Podmiot_Kraj) & ""
                 sesja_KNT.Save()
                 Form_Status_Dodaj_Opis("#PDodano kontrahenta: " & __Podmiot_Wartosc & " , NIP: " & rNIP)
 
@@ -372,13 +372,13 @@ Module Module_KNT
                 Form_StatusTree_Opis_AddNew(_TN_Status.Ostrzeżenie, "Błąd dodawania kontrahenta: " & __Podmiot_Wartosc & " , NIP: " & rNIP & "|Użyję kontrahenta: !NIEOKREŚLONY!", _TN_Poziom.Poziom_4, , _TN_Image.Ostrzeżenie, , _Tlo.Ostrzeżenie)
 
                 ' Any failure above, including the save, falls back to the generic contractor.
-                rKontrahent = Uzyj_KNT_Nieokreslony(rKontrahent, pom_tab_TraNag_row)
+                rKontrahent = Uzyj_KNT_Nieokreslony(rKontrahent, wiersz)
             End Try
         Else
             Form_Status_Dodaj_Opis("#PBrak kontrahenta: " & __Podmiot_Wartosc & " , NIP: " & rNIP & ",|" & "a nie zaznaczono zakładania kontrahentów!" & "|Użyję kontrahenta: !NIEOKREŚLONY!")
             Form_StatusTree_Opis_AddNew(_TN_Status.Ostrzeżenie, "Brak kontrahenta: " & __Podmiot_Wartosc & " , NIP: " & rNIP & ",|" & "a nie zaznaczono zakładania kontrahentów!" & "|Użyję kontrahenta: !NIEOKREŚLONY!", _TN_Poziom.Poziom_4, , _TN_Image.Ostrzeżenie, , _Tlo.Ostrzeżenie)
 
-            rKontrahent = Uzyj_KNT_Nieokreslony(rKontrahent, pom_tab_TraNag_row)
+            rKontrahent = Uzyj_KNT_Nieokreslony(rKontrahent, wiersz)
         End If
         Return rKontrahent
     End Function
@@ -389,7 +389,7 @@ Module Module_KNT
     ''' reaches the caller. This function calls no Save, and the rKontrahent passed in is
     ''' replaced.
     ''' </summary>
-    Private Function Uzyj_KNT_Nieokreslony(ByVal rKontrahent As Kontrahent, ByVal pom_tab_TraNag_row As DataRow) As Kontrahent
+    Private Function Uzyj_KNT_Nieokreslony(ByVal rKontrahent As Kontrahent, ByVal wiersz As DataRow) As Kontrahent
         sesja_KNT = JK_OPT_Login.CreateSession
 
         rKontrahent = sesja_KNT.CreateObject("CDN.Kontrahenci").Item("Knt_Kod='!NIEOKREŚLONY!'")
@@ -399,21 +399,21 @@ Module Module_KNT
         If Mid(__Nip_ISO, 1, 1) = "@" Then
             rKontrahent.KrajISO = Mid(__Nip_ISO, 2)
         ElseIf __Nip_ISO.Trim <> "" Then
-            rKontrahent.KrajISO = (pom_tab_TraNag_row(__Nip_ISO) & "").ToString.Trim.ToUpper
+            rKontrahent.KrajISO = (wiersz(__Nip_ISO) & "").Trim.ToUpper
         End If
 
         ' Unlike Dodaj_KNT, the NIP is not uppercased here.
-        rKontrahent.NipE = (pom_tab_TraNag_row(__Nip) & "").ToString.Replace(" ", "").Replace("-", "").Trim
+        rKontrahent.NipE = (wiersz(__Nip) & "").Replace(" ", "").Replace("-", "").Trim
         rKontrahent.Nazwa1 = Mid(__Podmiot_Nazwa_Wartosc, 1, 50)
         rKontrahent.Nazwa2 = Mid(__Podmiot_Nazwa_Wartosc, 51, 50)
         rKontrahent.Nazwa3 = Mid(__Podmiot_Nazwa_Wartosc, 101, 50)
-        If __Podmiot_Ulica.Trim.ToUpper <> "BRAK" Then rKontrahent.Adres.Ulica = CType(pom_tab_TraNag_row(__Podmiot_Ulica) & "", String)
-        If __Podmiot_Kod_Pocztowy.Trim.ToUpper <> "BRAK" Then rKontrahent.Adres.KodPocztowyZKreska = CType(pom_tab_TraNag_row(__Podmiot_Kod_Pocztowy) & "", String)
+        If __Podmiot_Ulica.Trim.ToUpper <> "BRAK" Then rKontrahent.Adres.Ulica = wiersz(__Podmiot_Ulica) & ""
+        If __Podmiot_Kod_Pocztowy.Trim.ToUpper <> "BRAK" Then rKontrahent.Adres.KodPocztowyZKreska = wiersz(__Podmiot_Kod_Pocztowy) & ""
         If __Podmiot_Miasto.Trim.ToUpper <> "BRAK" Then
-            rKontrahent.Adres.Miasto = CType(pom_tab_TraNag_row(__Podmiot_Miasto) & "", String)
-            rKontrahent.Adres.Poczta = CType(pom_tab_TraNag_row(__Podmiot_Miasto) & "", String)
+            rKontrahent.Adres.Miasto = wiersz(__Podmiot_Miasto) & ""
+            rKontrahent.Adres.Poczta = wiersz(__Podmiot_Miasto) & ""
         End If
-        If __Podmiot_Kraj.Trim.ToUpper <> "BRAK" Then rKontrahent.Adres.Kraj = CType(pom_tab_TraNag_row(__Podmiot_Kraj) & "", String)
+        If __Podmiot_Kraj.Trim.ToUpper <> "BRAK" Then rKontrahent.Adres.Kraj = wiersz(__Podmiot_Kraj) & ""
         Return rKontrahent
     End Function
 
@@ -422,7 +422,7 @@ Module Module_KNT
     ''' then akronim (the default), or NIP only. When every lookup fails, a new contractor comes
     ''' from Dodaj_KNT, which may itself return the generic one.
     ''' </summary>
-    Public Function Oddaj_KNT(ByVal pom_tab_TraNag_row As DataRow) As Kontrahent
+    Public Function Oddaj_KNT(ByVal wiersz As DataRow) As Kontrahent
         Oddaj_KNT = Nothing
 
         Dim rKontrahent As Kontrahent = New KontrahentClass
@@ -430,7 +430,7 @@ Module Module_KNT
 
         ' This NIP is not uppercased, unlike the one Dodaj_KNT builds, so lookups use the
         ' letter case from the sheet.
-        Dim rNIP As String = (pom_tab_TraNag_row(__Nip) & "").ToString.Replace(" ", "").Replace("-", "").Trim
+        Dim rNIP As String = (wiersz(__Nip) & "").Replace(" ", "").Replace("-", "").Trim
 
         If Form1.RadioButton_Po_Akronimie.Checked Then
             'Szukamy podmiotu po Akronimie
@@ -450,12 +450,12 @@ Module Module_KNT
                     Else
                         Form_Status_Dodaj_Opis("#PNie znalazłem po akronimie, NIP jest pusty, zakładam nowego kontrahenta...")
                         Form_StatusTree_Opis_AddNew(_TN_Status.Ostrzeżenie, "Nie znalazłem po akronimie, NIP jest pusty, zakładam nowego kontrahenta...", _TN_Poziom.Poziom_4, , _TN_Image.Ostrzeżenie, , _Tlo.Ostrzeżenie)
-                        rKontrahent = Dodaj_KNT(pom_tab_TraNag_row)
+                        rKontrahent = Dodaj_KNT(wiersz)
                     End If
                 Catch ex2 As Exception
                     Form_Status_Dodaj_Opis("#PNie znalazłem kontrahenta po NIP-ie ani po akronimie, zakładam nowego kontrahenta...")
                     Form_StatusTree_Opis_AddNew(_TN_Status.Ostrzeżenie, "Nie znalazłem kontrahenta po NIP-ie ani po akronimie, zakładam nowego kontrahenta...", _TN_Poziom.Poziom_4, , _TN_Image.Ostrzeżenie, , _Tlo.Ostrzeżenie)
-                    rKontrahent = Dodaj_KNT(pom_tab_TraNag_row)
+                    rKontrahent = Dodaj_KNT(wiersz)
                 End Try
             End Try
 
@@ -482,7 +482,7 @@ Module Module_KNT
                 Catch ex2 As Exception
                     Form_Status_Dodaj_Opis("#PNie znalazłem kontrahenta po NIP-ie ani po akronimie, zakładam nowego kontrahenta...")
                     Form_StatusTree_Opis_AddNew(_TN_Status.Ostrzeżenie, "Nie znalazłem kontrahenta po NIP-ie ani po akronimie, zakładam nowego kontrahenta...", _TN_Poziom.Poziom_4, , _TN_Image.Ostrzeżenie, , _Tlo.Ostrzeżenie)
-                    rKontrahent = Dodaj_KNT(pom_tab_TraNag_row)
+                    rKontrahent = Dodaj_KNT(wiersz)
                 End Try
             End Try
 
@@ -497,12 +497,12 @@ Module Module_KNT
                 Else
                     Form_Status_Dodaj_Opis("#PNie znalazłem kontrahenta po NIP-ie , zakładam nowego kontrahenta...")
                     Form_StatusTree_Opis_AddNew(_TN_Status.Ostrzeżenie, "Nie znalazłem kontrahenta po NIP-ie , zakładam nowego kontrahenta...", _TN_Poziom.Poziom_4, , _TN_Image.Ostrzeżenie, , _Tlo.Ostrzeżenie)
-                    rKontrahent = Dodaj_KNT(pom_tab_TraNag_row)
+                    rKontrahent = Dodaj_KNT(wiersz)
                 End If
             Catch ex As Exception
                 Form_Status_Dodaj_Opis("#PNie znalazłem kontrahenta po NIP-ie , zakładam nowego kontrahenta...")
                 Form_StatusTree_Opis_AddNew(_TN_Status.Ostrzeżenie, "Nie znalazłem kontrahenta po NIP-ie , zakładam nowego kontrahenta...", _TN_Poziom.Poziom_4, , _TN_Image.Ostrzeżenie, , _Tlo.Ostrzeżenie)
-                rKontrahent = Dodaj_KNT(pom_tab_TraNag_row)
+                rKontrahent = Dodaj_KNT(wiersz)
             End Try
         End If
 
