@@ -241,10 +241,9 @@ Public Module JK_Module_Optima
             JK_OPT_Nieokreslony = _JK_OPT_Sesja.CreateObject("CDN.Kontrahenci").Item("Knt_Kod='!NIEOKREŚLONY!'")
         End If
 
-        Dim kontrahent As Object = Type.GetType("CDNHeal.Kontrahent")
         ' The same cached object is returned on every call. Each call overwrites the fields set by
         ' the previous one, and this code never saves it.
-        kontrahent = JK_OPT_Nieokreslony
+        Dim kontrahent As Object = JK_OPT_Nieokreslony
 
         ' Spaces and dashes are removed, e.g. "123-456-32-18" gives "1234563218".
         kontrahent.NipE = _NIP.Replace(" ", "").Replace("-", "").Trim
@@ -281,7 +280,7 @@ Public Module JK_Module_Optima
                    ByVal _Miasto As String, _
                    ByVal _Ulica As String) As Object
         '*******************************************************************************
-        Dim kontrahent As Object = Type.GetType("CDNHeal.Kontrahent")
+        Dim kontrahent As Object
         Dim tmp_KNT_NIP As String
 
         If _czy_Nieokreslony Then
