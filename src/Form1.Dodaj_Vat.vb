@@ -43,12 +43,12 @@ Partial Public Class Form1
             '----------------------------------------------------------------------
             JK_OPT_Sesja = JK_OPT_Login.CreateSession
             Dim i_Il_Doc As Integer = 0
-            Dim i_Il_Doc2 As Integer = 0
+            Dim i_Il_Doc_W_Partii As Integer = 0
             ' Batch size read as text and converted to Integer. With 1 or less, every finished
             ' record is saved at once.
-            Dim Co_Ile_Logowac_Rekord As Integer = Rejestr_Odczytaj("Co ile dokumentów zapisywać do bazy", False).ToString.Trim
+            Dim Co_Ile_Zapisywac_Rekordy As Integer = Rejestr_Odczytaj("Co ile dokumentów zapisywać do bazy", False).ToString.Trim
             '----------------------------------------------------------------------
-            Dim Kontrahent1 As New CDNHeal.Kontrahent
+            Dim Kontrahent1 As CDNHeal.Kontrahent
             Dim Dokument_WSTAW As String = ""
             Dim DuplikatVATEx As String = ""
 
@@ -88,7 +88,6 @@ Partial Public Class Form1
                     '--------------------------------------------------------------
                     'Odszukanie PODMIOTU: "CDN.Kontrahenci" - Rozbicie na: Dokument {Numer}
                     '--------------------------------------------------------------
-                    Kontrahent1 = New CDNHeal.Kontrahent
                     Dokument_WSTAW = ""
                     ' The document number is part of the merge key together with the counterparty
                     ' code. It stays empty when the number column is unmapped.
@@ -131,8 +130,8 @@ Partial Public Class Form1
                             '--------------------------------------------------------------
                             If DuplikatVATEx = "" Then
                                 ' Only records to be saved count toward the batch.
-                                i_Il_Doc2 += 1
-                                If i_Il_Doc2 >= Co_Ile_Logowac_Rekord Then
+                                i_Il_Doc_W_Partii += 1
+                                If i_Il_Doc_W_Partii >= Co_Ile_Zapisywac_Rekordy Then
                                     Try
                                         '--------------------------------------------------------------
                                         Form_Status_Dodaj_Opis("Zapis danych do SQL-a (Sesja.Save) ...", False, "", False, False)
@@ -165,9 +164,9 @@ Partial Public Class Form1
                                 Form_Status_Dodaj_Opis("#NBłąd generowania zapisu VAT! - (" & VAT.Dokument & ") duplikacja z dokumentem(ami): " & t_lp, False, "", False, False)
                             End If
                             '--------------------------------------------------------------
-                            If i_Il_Doc2 >= Co_Ile_Logowac_Rekord Then
+                            If i_Il_Doc_W_Partii >= Co_Ile_Zapisywac_Rekordy Then
                                 JK_OPT_Sesja = JK_OPT_Login.CreateSession
-                                i_Il_Doc2 = 0
+                                i_Il_Doc_W_Partii = 0
                             End If
                             '--------------------------------------------------------------
                             JK_Redukuj_Pamiec()
