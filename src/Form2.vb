@@ -23,7 +23,7 @@ Public Class Form2
         '---------------------------------
         'SOLLAZO progress - pokaż
         If Module_JK_Licencja._Licencja_WersjaNr > 1 And Module_JK_Licencja._Licencja_WersjaNr < 999 Then
-            module_jk_progres.JK_Progres_Pokaz_Center_Form(Me, JK_Progres)
+            Module_JK_Progres.JK_Progres_Pokaz_Center_Form(Me, JK_Progres)
             My.Application.DoEvents()
         End If
         '-----------------------
@@ -56,7 +56,7 @@ Public Class Form2
 
         '--------------------------------------------------------
         'SOLLAZO progress - ukryj
-        module_jk_progres.JK_Progres_Ukryj(JK_Progres)
+        Module_JK_Progres.JK_Progres_Ukryj(JK_Progres)
 
         '--------------------------
         'Odznaczenie na gridzie i zakończenie ładowania
