@@ -26,7 +26,7 @@ Module Module1
                 __Podmiot_pom = JK_Bibliotekax_4.JK_Rejestry.Rejestr_Odczytaj("Podmiot", False).ToString.Replace(".", "#").Trim.Split(";")
             Catch ex As Exception
                 Form_Status_Dodaj_Opis("#CBłąd w zapisie konfiguracji pola: Podmiot; " & ex.Message, False)
-                Form_StatusTree_Opis_AddNew(1, "Błąd w zapisie konfiguracji pola: Podmiot; " & ex.Message, 4, -1, 20, False, 1, 0)
+                Form_StatusTree_Opis_AddNew(_TN_Status.Bazowanie, "Błąd w zapisie konfiguracji pola: Podmiot; " & ex.Message, _TN_Poziom.Dol, -1, _TN_Image.Warning_Small, False, _Tlo.Blada_Seria_Szary, _TN_Poziom.Brak)
                 Return False
             End Try
 
@@ -34,7 +34,7 @@ Module Module1
                 __Podmiot_Nazwa_pom = JK_Bibliotekax_4.JK_Rejestry.Rejestr_Odczytaj("Podmiot_Nazwa", False).ToString.Replace(".", "#").Trim.Split(";")
             Catch ex As Exception
                 Form_Status_Dodaj_Opis("#CBłąd w zapisie konfiguracji pola: Podmiot_Nazwa; " & ex.Message, False)
-                Form_StatusTree_Opis_AddNew(1, "Błąd w zapisie konfiguracji pola: Podmiot_Nazwa; " & ex.Message, 4, -1, 20, False, 1, 0)
+                Form_StatusTree_Opis_AddNew(_TN_Status.Bazowanie, "Błąd w zapisie konfiguracji pola: Podmiot_Nazwa; " & ex.Message, _TN_Poziom.Dol, -1, _TN_Image.Warning_Small, False, _Tlo.Blada_Seria_Szary, _TN_Poziom.Brak)
                 Return False
             End Try
 
@@ -112,7 +112,7 @@ Module Module1
                 Next
             Catch ex As Exception
                 Form_Status_Dodaj_Opis("#CBłąd w zapisie konfiguracji pola: Rodzaj_zakupu_Mapowanie; " & ex.Message, False)
-                Form_StatusTree_Opis_AddNew(1, "Błąd w zapisie konfiguracji pola: Rodzaj_zakupu_Mapowanie; " & ex.Message, 4, -1, 20, False, 1, 0)
+                Form_StatusTree_Opis_AddNew(_TN_Status.Bazowanie, "Błąd w zapisie konfiguracji pola: Rodzaj_zakupu_Mapowanie; " & ex.Message, _TN_Poziom.Dol, -1, _TN_Image.Warning_Small, False, _Tlo.Blada_Seria_Szary, _TN_Poziom.Brak)
                 Return False
             End Try
 
@@ -200,7 +200,7 @@ Module Module1
                 Next
             Catch ex As Exception
                 Form_Status_Dodaj_Opis("#CBłąd w zapisie konfiguracji pola: Forma_Platnosci_Mapowanie; " & ex.Message, False)
-                Form_StatusTree_Opis_AddNew(1, "Błąd w zapisie konfiguracji pola: Forma_Platnosci_Mapowanie; " & ex.Message, 4, -1, 20, False, 1, 0)
+                Form_StatusTree_Opis_AddNew(_TN_Status.Bazowanie, "Błąd w zapisie konfiguracji pola: Forma_Platnosci_Mapowanie; " & ex.Message, _TN_Poziom.Dol, -1, _TN_Image.Warning_Small, False, _Tlo.Blada_Seria_Szary, _TN_Poziom.Brak)
                 Return False
             End Try
 
@@ -217,7 +217,7 @@ Module Module1
                 Next
             Catch ex As Exception
                 Form_Status_Dodaj_Opis("#CBłąd w zapisie konfiguracji pola: Sposob_rozliczenia_Mapowanie; " & ex.Message, False)
-                Form_StatusTree_Opis_AddNew(1, "Błąd w zapisie konfiguracji pola: Sposob_rozliczenia_Mapowanie; " & ex.Message, 4, -1, 20, False, 1, 0)
+                Form_StatusTree_Opis_AddNew(_TN_Status.Bazowanie, "Błąd w zapisie konfiguracji pola: Sposob_rozliczenia_Mapowanie; " & ex.Message, _TN_Poziom.Dol, -1, _TN_Image.Warning_Small, False, _Tlo.Blada_Seria_Szary, _TN_Poziom.Brak)
                 Return False
             End Try
 
@@ -238,7 +238,7 @@ Module Module1
             ' names the function rather than the field, so the failing setting has to be found
             ' from the exception text.
             Form_Status_Dodaj_Opis("#CBłąd w zapisie konfiguracji pola: Wczytaj_Zmienne_Publiczne; " & ex.Message, False)
-            Form_StatusTree_Opis_AddNew(1, "Błąd w zapisie konfiguracji pola: Wczytaj_Zmienne_Publiczne; " & ex.Message, 4, -1, 20, False, 1, 0)
+            Form_StatusTree_Opis_AddNew(_TN_Status.Bazowanie, "Błąd w zapisie konfiguracji pola: Wczytaj_Zmienne_Publiczne; " & ex.Message, _TN_Poziom.Dol, -1, _TN_Image.Warning_Small, False, _Tlo.Blada_Seria_Szary, _TN_Poziom.Brak)
             Return False
         End Try
 
